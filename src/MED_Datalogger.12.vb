@@ -428,6 +428,28 @@ Private Sub PdfToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles
 
     End Sub
 
+    Delegate Sub UpdateCallback()
+
+    ''' <summary>
+    ''' Counts the firmware blocks the tool has acknowledged and gives the share of the file sent.
+    ''' </summary>
+    Private Function UpdatePercent() As Integer
+        updateBlocks += 1
+        Return CInt(Math.Min(100, updateBlocks * 51200 / New FileInfo(folderPath).Length))
+    End Function
+
+    Private Sub SetProgressTextGerman()
+        Label4.Text = "Übertragen: " & UpdatePercent() & " %"
+    End Sub
+
+    Private Sub SetProgressTextEnglish()
+        Label4.Text = "Transferred: " & UpdatePercent() & " %"
+    End Sub
+
+    Private Sub SetProgressTextFrench()
+        Label4.Text = "Transféré: " & UpdatePercent() & " %"
+    End Sub
+
     Private Sub SoftwareaktualisierenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SoftwareaktualisierenToolStripMenuItem.Click
         If BackgroundWorker1.IsBusy <> True Then
             Select Case My.Settings.Sprache
@@ -460,6 +482,7 @@ Private Sub PdfToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles
             If openFileDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
 
                 folderPath = openFileDialog1.FileName
+                updateBlocks = 0
 
                 ' RunWorkerAsync throws InvalidOperationException if BackgroundWorker2 is still
                 ' running.

@@ -631,8 +631,8 @@ Partial Public Class MED_Datalogger
         Me.Invoke(Sub() Button4.Visible = False)
         Me.Invoke(Sub() Label4.Visible = False)
 
-        Me.Invoke(Sub() updateListView())
-        Me.Invoke(Sub() updateListView2())
+        Me.Invoke(Sub() RefreshBox(text1))
+        Me.Invoke(Sub() RefreshLog(ComboBox2.Items(ComboBox2.Items.Count - 1), text1))
 
         Me.Invoke(Sub() Label1.Visible = False)
         Me.Invoke(Sub() Label4.Visible = False)
@@ -655,6 +655,24 @@ Partial Public Class MED_Datalogger
 
         BackgroundWorker1.CancelAsync()
 
+    End Sub
+
+    ''' <summary>
+    ''' Shows the connected tool (text1) in the tool box and names it in Label1.
+    ''' </summary>
+    Private Sub updateToolBox()
+        ComboBox1.Text = text1
+        Label1.Text = "Gerät " & text1 & " verbunden"
+    End Sub
+
+    Private Sub updateToolBox_En()
+        ComboBox1.Text = text1
+        Label1.Text = "Tool " & text1 & " connected"
+    End Sub
+
+    Private Sub updateToolBox_Fr()
+        ComboBox1.Text = text1
+        Label1.Text = "Outil " & text1 & " connecté"
     End Sub
 
     Private Function CreateParameterCommand(query As String, conn As SQLiteConnection, ParamArray values() As String) As SQLiteCommand

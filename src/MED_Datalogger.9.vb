@@ -3,6 +3,7 @@ Partial Public Class MED_Datalogger
     Inherits System.Windows.Forms.Form
 
     Public Shared Sub changeLabelText(ByVal Label1 As Label, ByVal whateva As String)
+        Label1.Invoke(Sub() Label1.Text = whateva)
     End Sub
 
 

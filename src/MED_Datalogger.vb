@@ -28,6 +28,7 @@ Partial Public Class MED_Datalogger
     Public all As Integer = 0
     Dim openFileDialog1 As New OpenFileDialog
     Dim folderPath As String
+    Dim updateBlocks As Integer
 
     Private components As System.ComponentModel.IContainer
 
