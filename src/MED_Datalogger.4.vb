@@ -107,6 +107,8 @@ Partial Public Class MED_Datalogger
             strFormat.Alignment = StringAlignment.Center
             strFormat.LineAlignment = StringAlignment.Center
             strFormat.FormatFlags = StringFormatFlags.NoFontFallback
+            ' Under Mono (libgdiplus) text clipped to its rectangle does not reach the printer.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then strFormat.FormatFlags = strFormat.FormatFlags Or StringFormatFlags.NoClip
             strFormat.Trimming = StringTrimming.EllipsisWord
             ' The lists are cleared for each job so a second print does not add to the first job's
             ' entries.

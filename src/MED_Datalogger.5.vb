@@ -15,6 +15,8 @@ Partial Public Class MED_Datalogger
         ' Any exception in this handler ends up in the Catch below. HasMorePages is then never set
         ' on that path, so it keeps its default of False and the job stops after the current page.
         Try
+            ' Mono's printer graphics take a unit for a point, not for 1/100 inch as on Windows.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then e.Graphics.Transform = New Drawing2D.Matrix(0.72F, 0F, 0F, 0.72F, 0F, 0F)
             ' iTopMargin is the vertical cursor for this page and restarts at the margin top on
             ' every PrintPage call.
             Dim iTopMargin As Integer = e.MarginBounds.Top
@@ -39,7 +41,7 @@ Partial Public Class MED_Datalogger
                     iTmpWidth = iTmpWidth + 9
                     'Größe des Strings messen
                     iHeaderHeight = CInt(e.Graphics.MeasureString(oColumn.HeaderText, _
-                        oColumn.InheritedStyle.Font, iTmpWidth).Height) + 11
+                        oColumn.HeaderCell.InheritedStyle.Font, iTmpWidth).Height) + 11
                     ' iHeaderHeight is overwritten for every column, so the last column's header
                     ' text sets the header height used for all columns. The lists get one entry
                     ' per grid column, in column order, and only while bFirstPage is True, so
@@ -278,7 +280,7 @@ Partial Public Class MED_Datalogger
                                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(arrColumnLefts(iCount), iTopMargin, _
                                     arrColumnWidths(iCount), iHeaderHeight))
 
-                                e.Graphics.DrawString(oColumn.HeaderText, Mask5, New SolidBrush(oColumn.InheritedStyle.ForeColor), _
+                                e.Graphics.DrawString(oColumn.HeaderText, Mask5, New SolidBrush(oColumn.HeaderCell.InheritedStyle.ForeColor), _
                                     New RectangleF(arrColumnLefts(iCount), iTopMargin, _
                                     arrColumnWidths(iCount), iHeaderHeight), strFormat)
                                 iCount += 1

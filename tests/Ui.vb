@@ -128,7 +128,17 @@ Friend NotInheritable Class Ui
     ''' </summary>
     Private Shared Sub Act(form As Form, action As Action)
         form.BeginInvoke(action)
-        Assert.True(Nudge(form, Function() Not OpenForms().Contains(form)), "the dialog did not close")
+        Assert.True(Nudge(form, Function() Not OpenForms().Contains(form) OrElse Not (form.Visible OrElse form.Modal)), "the dialog did not close")
+        Answered.Remove(form)
+    End Sub
+
+    ''' <summary>
+    ''' Waits for the next dialog, a form of the program such as Form2 or ChangeHeader, and fills
+    ''' and closes it on its thread.
+    ''' </summary>
+    Friend Shared Sub Answer(Of T As Form)(action As Action(Of T))
+        Dim form = CType(Dialog(), T)
+        Act(form, Sub() action(form))
     End Sub
 
     ''' <summary>

@@ -89,6 +89,30 @@ Public Class ExcelFile
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A column's width in points; one character of width is about 5.25 points.
+    ''' </summary>
+    Private Shared Function ColumnWidth(sheet As ExcelWorksheet, column As Integer) As Double
+        Return If(sheet.ColumnWidths.ContainsKey(column), sheet.ColumnWidths(column), ExcelColumn.DefaultWidth) * 5.25
+    End Function
+
+    ''' <summary>
+    ''' Breaks text at spaces into lines that fit the width, a character taken as 0.55 of the
+    ''' font size; a word longer than a line stays whole.
+    ''' </summary>
+    Private Shared Function Wrap(text As String, width As Double, fontSize As Double) As String()
+        Dim perLine As Integer = Math.Max(1, CInt(Math.Floor(width / (0.55 * fontSize))))
+        Dim lines As New List(Of String)
+        For Each word In text.Split(" "c)
+            If lines.Count > 0 AndAlso lines.Last().Length + 1 + word.Length <= perLine Then
+                lines(lines.Count - 1) &= " " & word
+            Else
+                lines.Add(word)
+            End If
+        Next
+        Return lines.ToArray()
+    End Function
+
     Private Shared Sub AddFooter(ws As IXLWorksheet, footer As HeaderFooter, occurrence As XLHFOccurrence)
         AddSection(ws.PageSetup.Footer.Left, footer.LeftSection, occurrence)
         AddSection(ws.PageSetup.Footer.Right, footer.RightSection, occurrence)
@@ -118,11 +142,10 @@ Public Class ExcelFile
             Dim left As Double = sheet.PrintOptions.LeftMargin * 72
             Dim usable As Double = pageWidth - left - sheet.PrintOptions.RightMargin * 72
             Dim lastColumn As Integer = Math.Max(sheet.CalculateMaxUsedColumns(), sheet.ColumnWidths.Keys.DefaultIfEmpty(-1).Max() + 1) - 1
-            ' Column widths in points; one character of width is about 5.25 points.
             Dim columnLefts As New Dictionary(Of Integer, Double)
             Dim x As Double = 0
             For c As Integer = 0 To lastColumn
-                Dim width As Double = If(sheet.ColumnWidths.ContainsKey(c), sheet.ColumnWidths(c), ExcelColumn.DefaultWidth) * 5.25
+                Dim width As Double = ColumnWidth(sheet, c)
                 If width > 0 Then
                     columnLefts(c) = x
                     x += width
@@ -136,16 +159,19 @@ Public Class ExcelFile
             Dim page As PdfPageBuilder = Nothing
             Dim y As Double = bottom
             For r As Integer = 0 To sheet.Rows.Count - 1
-                y -= lineHeight
-                If page Is Nothing Or y < bottom Then
+                ' Text of cells that wrap is broken into lines of the column's width.
+                Dim cells = sheet.RowCells(r).Where(Function(entry) entry.Value.Value IsNot Nothing AndAlso columnLefts.ContainsKey(entry.Key)).Select(Function(entry) Tuple.Create(entry.Key, If(entry.Value.Style.WrapText, Wrap(entry.Value.Value.ToString(), ColumnWidth(sheet, entry.Key) * scale, fontSize), {entry.Value.Value.ToString()}))).ToList()
+                Dim height As Double = lineHeight * Math.Max(1, cells.Select(Function(cell) cell.Item2.Length).DefaultIfEmpty(1).Max())
+                If page Is Nothing OrElse y - height < bottom Then
                     page = builder.AddPage(PageSize.A4, portrait)
-                    y = top - lineHeight
+                    y = top
                 End If
-                For Each entry In sheet.RowCells(r)
-                    If entry.Value.Value IsNot Nothing AndAlso columnLefts.ContainsKey(entry.Key) Then
-                        page.AddText(entry.Value.Value.ToString(), fontSize, New PdfPoint(left + columnLefts(entry.Key) * scale, y), font)
-                    End If
+                For Each cell In cells
+                    For i As Integer = 0 To cell.Item2.Length - 1
+                        page.AddText(cell.Item2(i), fontSize, New PdfPoint(left + columnLefts(cell.Item1) * scale, y - lineHeight * (i + 1)), font)
+                    Next
                 Next
+                y -= height
             Next
             If page Is Nothing Then builder.AddPage(PageSize.A4, portrait)
         Next
