@@ -7,7 +7,9 @@ source stubs/environment.sh || exit 1
 dotnet build MED_Datalogger.slnx -v quiet -nologo 2>&1 | grep -E " error |rror\(s\)"
 [ "${PIPESTATUS[0]}" -eq 0 ] || { echo "0 passed, 1 failed"; exit 1; }
 runner=$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3" -name xunit.console.exe -path "*net48*" | head -n 1)
-mono "$runner" tests/bin/Debug/net48/Tests.dll -parallel none -appdomains denied "$@" 2>&1 | tee /tmp/medlog-tests.log | grep -vE "^\s+at "
+timeout 1800 mono "$runner" tests/bin/Debug/net48/Tests.dll -parallel none -appdomains denied "$@" > /tmp/medlog-tests.log 2>&1
+# xunit's own lines are indented; the program's console output and stack frames are left out.
+grep -E "^  |^===" /tmp/medlog-tests.log | grep -vE "^\s+at "
 summary=$(grep -E "Total: [0-9]+" /tmp/medlog-tests.log | tail -n 1)
 total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$summary")
 failed=$(sed -E 's/.*Errors: ([0-9]+), Failed: ([0-9]+).*/\1 + \2/' <<<"$summary")
