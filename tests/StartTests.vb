@@ -50,7 +50,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub ExitIsRefusedWhileADownloadRuns()
-        Dim records = Enumerable.Range(1, 400).Select(Function(n) ToolStandIn.Record("M"c, n))
+        Dim records = Enumerable.Range(1, 2000).Select(Function(n) ToolStandIn.Record("M"c, n))
         Using tool As New ToolStandIn("M123456", ToolStandIn.Log("LOG1.LOG", {"Einstellung"}.Concat(records).ToArray())),
               ui As New Ui(port:=ToolStandIn.Port)
             ui.Run(Sub() ui.Form.Button3.PerformClick())

@@ -95,7 +95,7 @@ Public Class ToolTests
 
     <Fact>
     Public Sub CancelStopsTheDownloadAfterTheCurrentRecord()
-        Using tool As New ToolStandIn("M123456", ToolStandIn.Log("LOG1.LOG", {"Einstellung"}.Concat(Records("M"c, 1, 400)).ToArray())),
+        Using tool As New ToolStandIn("M123456", ToolStandIn.Log("LOG1.LOG", {"Einstellung"}.Concat(Records("M"c, 1, 2000)).ToArray())),
               ui As New Ui(port:=ToolStandIn.Port)
             ui.Run(Sub() ui.Form.Button3.PerformClick())
             Ui.Press("OK", shows:="Datentransfer am Gerät aktivieren!")
@@ -103,7 +103,7 @@ Public Class ToolTests
             ui.Run(Sub() ui.Form.Button4.PerformClick())
             ui.WaitIdle()
             Dim count = CLng(ui.Query("SELECT COUNT(*) FROM satz").Rows(0)(0))
-            Assert.InRange(count, 1L, 399L)
+            Assert.InRange(count, 1L, 1999L)
             Assert.Equal("Laden der Daten abgebrochen", ui.Form.Label1.Text)
         End Using
     End Sub
@@ -157,7 +157,8 @@ Public Class ToolTests
                     Ui.Press("OK", shows:="Datentransfer am Gerät aktivieren!")
                     Ui.Finish(pressed)
                     Assert.Equal("Uhr gestellt.", ui.Form.Label1.Text)
-                    Dim clock = Date.Parse(File.ReadAllText(standIn.Memory("clock")))
+                    Dim clock As Date
+                    Ui.WaitFor(Function() File.Exists(standIn.Memory("clock")) AndAlso Date.TryParse(File.ReadAllText(standIn.Memory("clock")), clock))
                     Assert.InRange(clock, Date.Now.AddSeconds(-10), Date.Now.AddSeconds(1))
                 End Using
             Next
@@ -183,8 +184,7 @@ Public Class ToolTests
             Ui.Finish(pressed)
             Ui.Press("OK", shows:="Datentransfer am Gerät aktivieren!")
             ui.WaitIdle()
-            Ui.WaitFor(Function() IO.File.Exists(tool.Memory("firmware.bin")))
-            Assert.Equal(image, IO.File.ReadAllBytes(tool.Memory("firmware.bin")))
+            Ui.WaitFor(Function() IO.File.Exists(tool.Memory("firmware.bin")) AndAlso IO.File.ReadAllBytes(tool.Memory("firmware.bin")).SequenceEqual(image))
             Assert.Equal("Update abgeschlossen.", ui.Form.Label1.Text)
             Assert.Equal("Übertragen: 100 %", ui.Form.Label4.Text)
         End Using
