@@ -149,31 +149,45 @@ Public Class ExportTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub PrintPutsTheLetterheadTheLogAndEveryRecordOnPages()
+    ''' <summary>
+    ''' Prints the log shown with the print dialog confirmed and reads back, page by page, what
+    ''' the PDF printer wrote to ~/PDF.
+    ''' </summary>
+    Private Shared Function Print(ui As Ui) As String()
         Dim printed = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
         Directory.CreateDirectory(printed)
         Dim before = Directory.GetFiles(printed)
-        Using ui = Shown("M123456", "LOG1.LOG", records:=80)
-            Dim pressed = Ui.Begin(Sub() ui.Form.DruckenToolStripMenuItem.PerformClick())
-            Ui.Press("OK", shows:="Print")
-            Ui.Finish(pressed)
-        End Using
+        Dim pressed = Ui.Begin(Sub() ui.Form.DruckenToolStripMenuItem.PerformClick())
+        Ui.Press("OK", shows:="Print")
+        Ui.Finish(pressed)
         Dim pdf As String = Nothing
         Ui.WaitFor(Function()
                        pdf = Directory.GetFiles(printed, "*.pdf").Except(before).FirstOrDefault()
                        Return pdf IsNot Nothing AndAlso New FileInfo(pdf).Length > 0
                    End Function, 60)
         Threading.Thread.Sleep(1000)
-        Dim text = Process.Start(New ProcessStartInfo("pdftotext", "-layout """ & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd()
-        Dim pages = text.Split(ChrW(12))
-        Assert.Contains("Beispielwerk Werkzeuge GmbH & Co. KG", pages(0))
-        Assert.Contains(": M123456, Dateiname: LOG1.LOG", pages(0))
-        Assert.Contains(Date.Now.ToLongDateString(), pages(0))
-        Assert.Contains("Drehmoment Ist", pages(0))
-        Assert.Contains("10:00:01", pages(0))
-        Assert.Contains(": M123456, Dateiname: LOG1.LOG", pages(1))
-        Assert.Contains("10:00:080", pages.Last(Function(p) p.Trim() <> ""))
+        Return Process.Start(New ProcessStartInfo("pdftotext", "-layout """ & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd().Split(ChrW(12))
+    End Function
+
+    <Fact>
+    Public Sub PrintPutsTheLetterheadTheLogAndEveryRecordOnPages()
+        Using ui = Shown("M123456", "LOG1.LOG", records:=80)
+            Dim pages = Print(ui)
+            Assert.Contains("Beispielwerk Werkzeuge GmbH & Co. KG", pages(0))
+            Assert.Contains(": M123456, Dateiname: LOG1.LOG", pages(0))
+            Assert.Contains(Date.Now.ToLongDateString(), pages(0))
+            Assert.Contains("Drehmoment Ist", pages(0))
+            Assert.Contains("10:00:01", pages(0))
+            Assert.Contains(": M123456, Dateiname: LOG1.LOG", pages(1))
+            Assert.Contains("10:00:080", pages.Last(Function(p) p.Trim() <> ""))
+
+            Ui.Settings.Sprache = 1
+            ui.Pick("B123456", "LOG1.LOG")
+            pages = Print(ui)
+            Assert.Contains("Tool: B123456, File: LOG1.LOG", pages(0))
+            Assert.Contains("Actual Torque", pages(0))
+            Assert.Contains("10:00:02", pages(0))
+        End Using
     End Sub
 
     <Fact>
