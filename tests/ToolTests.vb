@@ -113,10 +113,7 @@ Public Class ToolTests
         Using tool As New ToolStandIn("M123456", ToolStandIn.Log("LOG1.LOG", {"Einstellung"}.Concat(Records("M"c, 1, 2)).ToArray()), ToolStandIn.Log("LOG2.LOG", {"Einstellung"}.Concat(Records("M"c, 1, 2)).ToArray())),
               ui As New Ui(port:=ToolStandIn.Port)
             Load(ui)
-            ui.Pick("M123456", "LOG1.LOG")
-            Dim pressed = Ui.Begin(Sub() ui.Form.Button2.PerformClick())
-            Ui.Press("OK", shows:="Logdatei wird NUR vom Gerät gelöscht.")
-            Ui.Finish(pressed)
+            CloseSelected(ui, "M123456", "LOG1.LOG")
             Ui.WaitFor(Function() tool.LogNames().SequenceEqual({"LOG2.LOG"}))
             Dim closed = ui.Query("SELECT Name, Geschlossen FROM logs ORDER BY ID")
             Assert.Matches("^LOG1\.LOG_.+_G$", closed.Rows(0)("Name").ToString())
@@ -124,6 +121,21 @@ Public Class ToolTests
             Assert.Equal("LOG2.LOG", closed.Rows(1)("Name"))
             Assert.Equal(closed.Rows(0)("Name"), ui.Form.ComboBox2.Items(0))
         End Using
+        Using tool As New ToolStandIn("X-Wrench", ToolStandIn.Log("STANDARD.LOG", {"Einstellung"}.Concat(Records("X"c, 1, 2)).ToArray())),
+              ui As New Ui(port:=ToolStandIn.Port)
+            ui.Run(Sub() ui.Form.ComboBox1.Text = "X-Wrench")
+            Load(ui)
+            CloseSelected(ui, "X-Wrench", "STANDARD.LOG")
+            Ui.WaitFor(Function() File.ReadAllLines(Path.Combine(tool.Folder, "logs", "STANDARD.LOG")).SequenceEqual({"Einstellung"}))
+            Assert.Matches("^STANDARD\.LOG_.+_G$", ui.Query("SELECT Name FROM logs").Rows(0)(0).ToString())
+        End Using
+    End Sub
+
+    Private Shared Sub CloseSelected(ui As Ui, tool As String, log As String)
+        ui.Pick(tool, log)
+        Dim pressed = Ui.Begin(Sub() ui.Form.Button2.PerformClick())
+        Ui.Press("OK", shows:="Logdatei wird NUR vom Gerät gelöscht.")
+        Ui.Finish(pressed)
     End Sub
 
     <Fact>
