@@ -53,9 +53,7 @@ Public Class StartTests
         Dim records = Enumerable.Range(1, 2000).Select(Function(n) ToolStandIn.Record("M"c, n))
         Using tool As New ToolStandIn("M123456", ToolStandIn.Log("LOG1.LOG", {"Einstellung"}.Concat(records).ToArray())),
               ui As New Ui(port:=ToolStandIn.Port)
-            ui.Run(Sub() ui.Form.Button3.PerformClick())
-            Ui.Press("OK", shows:="Datentransfer am Gerät aktivieren!")
-            Ui.WaitFor(Function() ui.Form.Label4.Visible)
+            ToolTests.StartLoad(ui)
             For Each exitControl As Action In {Sub() ui.Form.Button1.PerformClick(), Sub() ui.Form.ExitToolStripMenuItem.PerformClick()}
                 Dim pressed = Ui.Begin(exitControl)
                 Ui.Press("OK", shows:="Funktion nicht möglich. Datentransfer aktiv. Mit Abbrechen Datentransfer beenden.")

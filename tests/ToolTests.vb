@@ -9,11 +9,16 @@ Public Class ToolTests
     End Function
 
     ''' <summary>
-    ''' Presses "Daten laden", confirms the prompt and waits until the download has ended.
+    ''' Presses "Daten laden", confirms the prompt and waits until the records are coming in.
     ''' </summary>
-    Private Shared Sub Load(ui As Ui)
+    Friend Shared Sub StartLoad(ui As Ui)
         ui.Run(Sub() ui.Form.Button3.PerformClick())
         Ui.Press("OK", shows:="Datentransfer am Gerät aktivieren!")
+        Ui.WaitFor(Function() ui.Form.Label4.Visible OrElse Not ui.Form.BackgroundWorker1.IsBusy)
+    End Sub
+
+    Private Shared Sub Load(ui As Ui)
+        StartLoad(ui)
         ui.WaitIdle()
     End Sub
 
@@ -97,9 +102,7 @@ Public Class ToolTests
     Public Sub CancelStopsTheDownloadAfterTheCurrentRecord()
         Using tool As New ToolStandIn("M123456", ToolStandIn.Log("LOG1.LOG", {"Einstellung"}.Concat(Records("M"c, 1, 2000)).ToArray())),
               ui As New Ui(port:=ToolStandIn.Port)
-            ui.Run(Sub() ui.Form.Button3.PerformClick())
-            Ui.Press("OK", shows:="Datentransfer am Gerät aktivieren!")
-            Ui.WaitFor(Function() ui.Form.Label4.Visible)
+            StartLoad(ui)
             ui.Run(Sub() ui.Form.Button4.PerformClick())
             ui.WaitIdle()
             Dim count = CLng(ui.Query("SELECT COUNT(*) FROM satz").Rows(0)(0))
