@@ -435,7 +435,7 @@ Private Sub PdfToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles
     ''' </summary>
     Private Function UpdatePercent() As Integer
         updateBlocks += 1
-        Return CInt(Math.Min(100, updateBlocks * 512 * 100 / New FileInfo(folderPath).Length))
+        Return CInt(Math.Min(100, CLng(updateBlocks) * 512 * 100 / New FileInfo(folderPath).Length))
     End Function
 
     Private Sub SetProgressTextGerman()

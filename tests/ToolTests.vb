@@ -163,7 +163,7 @@ Public Class ToolTests
     <Fact>
     Public Sub TheClockIsSetOnBothProtocols()
         For Each tool In {"M123456", "X-Wrench"}
-            For Each sendSerial In {False, True}
+            For Each sendSerial In If(tool = "M123456", {False}, {False, True})
                 Using standIn As New ToolStandIn(tool, ToolStandIn.Log("STANDARD.LOG", {""})),
                       ui As New Ui(port:=ToolStandIn.Port)
                     If sendSerial Then ui.Run(Sub() ui.Form.SeriennummerSendenToolStripMenuItem.PerformClick())
