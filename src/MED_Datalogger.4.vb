@@ -85,6 +85,13 @@ Partial Public Class MED_Datalogger
                 Dim margins As New System.Drawing.Printing.Margins(20, 30, 100, 60)
                 PrintDocument1.DefaultPageSettings.Margins = margins
                 PrintDocument1.DefaultPageSettings.Landscape = True
+                ' Mono swaps a landscape page's margins and has CUPS turn only the first page: a
+                ' landscape-shaped paper printed upright gives the same page.
+                If Type.GetType("Mono.Runtime") IsNot Nothing Then
+                    Dim paper = PrintDocument1.DefaultPageSettings.PaperSize
+                    PrintDocument1.DefaultPageSettings.PaperSize = New System.Drawing.Printing.PaperSize(paper.PaperName, Math.Max(paper.Width, paper.Height), Math.Min(paper.Width, paper.Height))
+                    PrintDocument1.DefaultPageSettings.Landscape = False
+                End If
                 PrintDocument1.DocumentName = ComboBox2.Text
                 PrintDocument1.Print()
                 Return
@@ -107,8 +114,6 @@ Partial Public Class MED_Datalogger
             strFormat.Alignment = StringAlignment.Center
             strFormat.LineAlignment = StringAlignment.Center
             strFormat.FormatFlags = StringFormatFlags.NoFontFallback
-            ' Under Mono (libgdiplus) text clipped to its rectangle does not reach the printer.
-            If Type.GetType("Mono.Runtime") IsNot Nothing Then strFormat.FormatFlags = strFormat.FormatFlags Or StringFormatFlags.NoClip
             strFormat.Trimming = StringTrimming.EllipsisWord
             ' The lists are cleared for each job so a second print does not add to the first job's
             ' entries.

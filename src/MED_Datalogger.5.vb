@@ -15,8 +15,12 @@ Partial Public Class MED_Datalogger
         ' Any exception in this handler ends up in the Catch below. HasMorePages is then never set
         ' on that path, so it keeps its default of False and the job stops after the current page.
         Try
-            ' Mono's printer graphics take a unit for a point, not for 1/100 inch as on Windows.
-            If Type.GetType("Mono.Runtime") IsNot Nothing Then e.Graphics.Transform = New Drawing2D.Matrix(0.72F, 0F, 0F, 0.72F, 0F, 0F)
+            ' Mono (libgdiplus) draws text in points whatever the PageUnit, and shapes in the
+            ' PageUnit: with both in points, this scale makes a unit 1/100 inch as on Windows.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then
+                e.Graphics.PageUnit = GraphicsUnit.Point
+                e.Graphics.Transform = New Drawing2D.Matrix(0.72F, 0F, 0F, 0.72F, 0F, 0F)
+            End If
             ' iTopMargin is the vertical cursor for this page and restarts at the margin top on
             ' every PrintPage call.
             Dim iTopMargin As Integer = e.MarginBounds.Top

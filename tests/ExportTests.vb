@@ -151,7 +151,8 @@ Public Class ExportTests
 
     ''' <summary>
     ''' Prints the log shown with the print dialog confirmed and reads back, page by page, what
-    ''' the PDF printer wrote to ~/PDF.
+    ''' the PDF printer wrote to ~/PDF, after checking that every page is landscape and every word
+    ''' lies within its page.
     ''' </summary>
     Private Shared Function Print(ui As Ui) As String()
         Dim printed = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
@@ -166,7 +167,17 @@ Public Class ExportTests
                        Return pdf IsNot Nothing AndAlso New FileInfo(pdf).Length > 0
                    End Function, 60)
         Threading.Thread.Sleep(1000)
-        Return Process.Start(New ProcessStartInfo("pdftotext", "-layout """ & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd().Split(ChrW(12))
+        Dim read = Function(options As String) Process.Start(New ProcessStartInfo("pdftotext", options & " """ & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd()
+        Dim number = Function(m As Text.RegularExpressions.Match, group As Integer) Double.Parse(m.Groups(group).Value, Globalization.CultureInfo.InvariantCulture)
+        Dim boxes = Text.RegularExpressions.Regex.Split(read("-bbox"), "<page ").Skip(1).ToArray()
+        For Each page In boxes
+            Dim size = Text.RegularExpressions.Regex.Match(page, "width=""([-.\d]+)"" height=""([-.\d]+)""")
+            Assert.True(number(size, 1) > number(size, 2), "a page is not landscape")
+            For Each word As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(page, "xMin=""([-.\d]+)"" yMin=""([-.\d]+)"" xMax=""([-.\d]+)"" yMax=""([-.\d]+)"">([^<]*)<")
+                Assert.True(number(word, 1) >= 0 AndAlso number(word, 2) >= 0 AndAlso number(word, 3) <= number(size, 1) AndAlso number(word, 4) <= number(size, 2), word.Groups(5).Value & " lies off its page")
+            Next
+        Next
+        Return read("-layout").Split(ChrW(12)).Take(boxes.Length).ToArray()
     End Function
 
     <Fact>
@@ -174,19 +185,26 @@ Public Class ExportTests
         Using ui = Shown("M123456", "LOG1.LOG", records:=80)
             Dim pages = Print(ui)
             Assert.Contains("Beispielwerk Werkzeuge GmbH & Co. KG", pages(0))
-            Assert.Contains(": M123456, Dateiname: LOG1.LOG", pages(0))
-            Assert.Contains(Date.Now.ToLongDateString(), pages(0))
             Assert.Contains("Drehmoment Ist", pages(0))
-            Assert.Contains("10:00:01", pages(0))
-            Assert.Contains(": M123456, Dateiname: LOG1.LOG", pages(1))
-            Assert.Contains("10:00:080", pages.Last(Function(p) p.Trim() <> ""))
+            For n = 0 To pages.Length - 1
+                Assert.Contains(": M123456, Dateiname: LOG1.LOG", pages(n))
+                Assert.Contains(Date.Now.ToLongDateString(), pages(n))
+                Assert.Contains("Seite " & (n + 1), pages(n))
+            Next
+            For record = 1 To 80
+                Assert.Contains("10:00:0" & record & " ", String.Join("", pages))
+            Next
 
-            Ui.Settings.Sprache = 1
-            ui.Pick("B123456", "LOG1.LOG")
-            pages = Print(ui)
-            Assert.Contains("Tool: B123456, File: LOG1.LOG", pages(0))
-            Assert.Contains("Actual Torque", pages(0))
-            Assert.Contains("10:00:02", pages(0))
+            For Each language In {Tuple.Create(1, "Tool: B123456, File: LOG1.LOG", "Actual Torque"), Tuple.Create(2, "Outil: B123456,Fichier: LOG1.LOG", "Couple actuel")}
+                Ui.Settings.Sprache = language.Item1
+                ui.Restart()
+                ui.Pick("B123456", "LOG1.LOG")
+                pages = Print(ui)
+                Assert.Contains(language.Item2, pages(0))
+                Assert.Contains(language.Item3, pages(0))
+                Assert.Contains("Page 1", pages(0))
+                Assert.Contains("10:00:02", pages(0))
+            Next
         End Using
     End Sub
 

@@ -46,6 +46,8 @@ Friend NotInheritable Class Ui
         Folder = Path.Combine(Path.GetTempPath(), "medlog-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Folder)
         Directory.SetCurrentDirectory(Folder)
+        ' Mono's Reset saves every setting blank unless the settings have been read once.
+        Settings.Sprache.ToString()
         Settings.Reset()
         Settings.Sprache = language
         Settings.Port = port
