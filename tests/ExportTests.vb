@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Text.RegularExpressions
 Imports ClosedXML.Excel
 Imports GemBox.Spreadsheet
 Imports UglyToad.PdfPig
@@ -168,12 +169,12 @@ Public Class ExportTests
                    End Function, 60)
         Threading.Thread.Sleep(1000)
         Dim read = Function(options As String) Process.Start(New ProcessStartInfo("pdftotext", options & " """ & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd()
-        Dim number = Function(m As Text.RegularExpressions.Match, group As Integer) Double.Parse(m.Groups(group).Value, Globalization.CultureInfo.InvariantCulture)
-        Dim boxes = Text.RegularExpressions.Regex.Split(read("-bbox"), "<page ").Skip(1).ToArray()
+        Dim number = Function(m As Match, group As Integer) Double.Parse(m.Groups(group).Value, Globalization.CultureInfo.InvariantCulture)
+        Dim boxes = Regex.Split(read("-bbox"), "<page ").Skip(1).ToArray()
         For Each page In boxes
-            Dim size = Text.RegularExpressions.Regex.Match(page, "width=""([-.\d]+)"" height=""([-.\d]+)""")
+            Dim size = Regex.Match(page, "width=""([-.\d]+)"" height=""([-.\d]+)""")
             Assert.True(number(size, 1) > number(size, 2), "a page is not landscape")
-            For Each word As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(page, "xMin=""([-.\d]+)"" yMin=""([-.\d]+)"" xMax=""([-.\d]+)"" yMax=""([-.\d]+)"">([^<]*)<")
+            For Each word As Match In Regex.Matches(page, "xMin=""([-.\d]+)"" yMin=""([-.\d]+)"" xMax=""([-.\d]+)"" yMax=""([-.\d]+)"">([^<]*)<")
                 Assert.True(number(word, 1) >= 0 AndAlso number(word, 2) >= 0 AndAlso number(word, 3) <= number(size, 1) AndAlso number(word, 4) <= number(size, 2), word.Groups(5).Value & " lies off its page")
             Next
         Next
