@@ -56,12 +56,12 @@ Partial Public Class MED_Datalogger
             End Try
 
         End While
-        ' This lookup matches on the name alone, without the tool ID. When logs of different tools
-        ' share a name, the last row read supplies LogId, which may not be the log whose remarks
-        ' were shown.
-        query = "SELECT * FROM logs WHERE Name= @name"
+        ' Matched on name and tool ID like the remarks, so same-named logs of other tools are
+        ' never shown.
+        query = "SELECT * FROM logs WHERE Name= @name AND TID = @tid"
         Dim comm4 As New SQLiteCommand(query, db2)
         comm4.Parameters.AddWithValue("@name", LOgn)
+        comm4.Parameters.AddWithValue("@tid", IDT)
         Dim readerl As SQLiteDataReader = comm4.ExecuteReader
         Dim LogId As String = Nothing
         While readerl.Read
@@ -126,8 +126,7 @@ Partial Public Class MED_Datalogger
         ' The adapter builds its own select command from query. The @lid parameter is bound on
         ' that command, and the grid rows depend only on it.
         Dim sda As New SQLiteDataAdapter(query, db2)
-        ' LogId comes from the name-only lookup above, so the rows shown follow that rule and not
-        ' the tool ID.
+        ' LogId comes from the name and tool ID lookup above.
         sda.SelectCommand.Parameters.AddWithValue("@lid", LogId)
         Dim dbdataset As New DataTable()
 

@@ -67,9 +67,11 @@ Partial Public Class MED_Datalogger
 
         myform.Label1.Update()
 
-        ' ShowDialog blocks until Form2 closes. The UPDATE below then writes whatever text the
-        ' dialog holds, whichever way it was closed.
-        myform.ShowDialog()
+        ' ShowDialog blocks until Form2 closes. Only a save writes the text below.
+        If myform.ShowDialog() <> DialogResult.OK Then
+            dbcon.Close()
+            Exit Sub
+        End If
 
         Dim text As String = myform.RichTextBox1.Text
 
@@ -165,7 +167,10 @@ Partial Public Class MED_Datalogger
         myform.RichTextBox1.Text = RichTextBox2.Text
 
         myform.Label1.Update()
-        myform.ShowDialog()
+        If myform.ShowDialog() <> DialogResult.OK Then
+            dbcon.Close()
+            Exit Sub
+        End If
         Dim text As String = myform.RichTextBox1.Text
         sqlquery = "UPDATE  logs SET Bemerkung = @bemerkung WHERE ID = @id"
         Dim selcmd2 As New SQLiteCommand(sqlquery, dbcon)
@@ -397,7 +402,11 @@ Partial Public Class MED_Datalogger
             Case 2
                 msg = MsgBox("Le fichier seul sera supprimé de l'outil.", MsgBoxStyle.OkCancel)
         End Select
-        ' Only the prompts and Label1 depend on OK. The close loop below runs even after Cancel.
+        ' Cancel ends here, before any log is closed.
+        If msg <> 1 Then
+            all = 0
+            Exit Sub
+        End If
         If msg = 1 Then
 
             Select Case My.Settings.Sprache

@@ -407,6 +407,7 @@ Private Sub PdfToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles
             Me.Invoke(Sub() Label4.Visible = True)
             Me.Invoke(Sub() Label4.Update())
         Loop
+        DataBinary.Close()
 
         ' Sent with Write rather than WriteLine, so no line terminator follows.
         mySerialPort.Write("Fertig")
@@ -451,7 +452,7 @@ Private Sub PdfToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles
     End Sub
 
     Private Sub SoftwareaktualisierenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SoftwareaktualisierenToolStripMenuItem.Click
-        If BackgroundWorker1.IsBusy <> True Then
+        If BackgroundWorker1.IsBusy <> True And BackgroundWorker2.IsBusy <> True Then
             Select Case My.Settings.Sprache
                 Case 0
                     Dim update As String = InputBox("Bitte für das Update das Kennwort eingeben." + vbCrLf + "Achtung, Gerät startet nach dem Update neu.", defaultResponse:="", Title:="Kennwort eingeben")
@@ -484,8 +485,6 @@ Private Sub PdfToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles
                 folderPath = openFileDialog1.FileName
                 updateBlocks = 0
 
-                ' RunWorkerAsync throws InvalidOperationException if BackgroundWorker2 is still
-                ' running.
                 BackgroundWorker2.WorkerSupportsCancellation = True
                 BackgroundWorker2.RunWorkerAsync()
             End If

@@ -147,17 +147,15 @@ Partial Public Class MED_Datalogger
 
         For Each Port In Ports
             ' Each port becomes a drop-down item wired to OptionClick. With no ports the list is
-            ' empty and the index lookup below throws into the Catch.
+            ' empty and the lookup below throws into the Catch.
             AddHandler CType(PortWählenToolStripMenuItem.DropDownItems.Add(Port), ToolStripItem).Click, AddressOf OptionClick
         Next
 
-        ' Any failure here is swallowed, for example a saved index past the end of the port list.
+        ' Any failure here is swallowed, for example a saved port that is not listed now.
         ' No port is then checked and the rest of this block is skipped.
         Try
-            ' My.Settings.Com is a position in the sorted port list, not a port name. If ports are
-            ' added or removed, the same index checks a different port.
-            itemClicked = PortWählenToolStripMenuItem.DropDownItems(My.Settings.Com)
-            itemClicked = PortWählenToolStripMenuItem.DropDownItems(My.Settings.Com)
+            ' The saved port is found by its name, so added or removed ports do not shift it.
+            itemClicked = PortWählenToolStripMenuItem.DropDownItems.Cast(Of ToolStripItem)().First(Function(i) i.Text = My.Settings.Port)
             itemClicked.CheckState = CheckState.Checked
             mySerialPort.PortName = My.Settings.Port
         Catch ex As Exception

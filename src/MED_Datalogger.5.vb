@@ -61,6 +61,7 @@ Partial Public Class MED_Datalogger
                         ' throws here, and the empty Catch lets the page print without it.
                         Dim Logo As Image = Image.FromFile(My.Settings.Logo)
                         e.Graphics.DrawImage(Logo, e.MarginBounds.Left, e.MarginBounds.Top - 5, 152, 37)
+                        Logo.Dispose()
                     Catch ex As Exception
                     End Try
 
@@ -302,8 +303,7 @@ Partial Public Class MED_Datalogger
 
                     'Printausgabe der Tabellenzeilen
                     For Each oCell As DataGridViewCell In oRow.Cells
-                        ' A cell whose Value is Nothing throws at ToString below, and the outer
-                        ' Catch ends the job.
+                        ' A cell whose Value is Nothing prints as an empty cell.
                         If oCell.ColumnIndex <> 20 And oCell.ColumnIndex <> 21 And oCell.ColumnIndex <> 22 And oCell.ColumnIndex <> 23 Then
                             ' iRow Mod 2 is nonzero for odd indexes, so the second, fourth, … rows
                             ' are shaded light gray. The shading is drawn before the text and
@@ -315,7 +315,7 @@ Partial Public Class MED_Datalogger
                             End If
 
                             'Druckausgabe der Textinformationen
-                            e.Graphics.DrawString(oCell.Value.ToString, Mask5, _
+                            e.Graphics.DrawString(Convert.ToString(oCell.Value), Mask5, _
                                 New SolidBrush(oCell.InheritedStyle.ForeColor), _
                                 New RectangleF(arrColumnLefts(iCount), iTopMargin, _
                                 arrColumnWidths(iCount), iCellHeight), strFormat)
@@ -336,8 +336,8 @@ Partial Public Class MED_Datalogger
                 ' Each row advances the cursor by iHeaderHeight and then subtracts this amount.
                 ' The row step is iHeaderHeight - 15 for device numbers starting with "A" or "B",
                 ' and iHeaderHeight - 25 otherwise. Example: header height 40 gives a step of 25
-                ' or 15. An empty device number throws at Text(0).
-                If ComboBox1.Text(0) = "B" Or ComboBox1.Text(0) = "A" Then
+                ' or 15.
+                If ComboBox1.Text.StartsWith("B") Or ComboBox1.Text.StartsWith("A") Then
                     iTopMargin = iTopMargin - 15
                 Else
                     iTopMargin = iTopMargin - 25

@@ -66,6 +66,8 @@ Partial Public Class MED_Datalogger
 
                 Thread.Sleep(1000)
                 If ComboBox1.Text(0) = "A" Or ComboBox1.Text(0) = "B" Or ComboBox1.Text(0) = "H" Or ComboBox1.Text(0) = "V" Or ComboBox1.Text(0) = "M" Or ComboBox1.Text(0) = "S" Or ComboBox1.Text(0) = "" Then
+                    ' Reset so the "Ok" of the connect wait does not count as the reply to Set Time.
+                    Fehler = ""
                     mySerialPort.WriteLine("Set Time")
 
                     While (Fehler <> "Ok")
@@ -86,15 +88,16 @@ Partial Public Class MED_Datalogger
                 Else
 
                     ' Seconds since 1970-01-01 UTC. TotalSeconds is a Double, so the value sent
-                    ' carries a fractional part.
+                    ' carries a fractional part, always with a decimal point, since the comma
+                    ' separates the fields.
                     Dim now As Double = (DateTime.UtcNow - New DateTime(1970, 1, 1, 0, 0, 0)).TotalSeconds
                     ' With the menu option checked, the device name is put in front of the
                     ' command, for example "X1RTC,<seconds>".
                     If SeriennummerSendenToolStripMenuItem.Checked = True Then
-                        mySerialPort.WriteLine(ComboBox1.Text + "RTC" + "," & now)
+                        mySerialPort.WriteLine(ComboBox1.Text + "RTC" + "," & now.ToString(Globalization.CultureInfo.InvariantCulture))
 
                     Else
-                        mySerialPort.WriteLine("RTC" + "," & now)
+                        mySerialPort.WriteLine("RTC" + "," & now.ToString(Globalization.CultureInfo.InvariantCulture))
 
                     End If
                     Fehler = ""

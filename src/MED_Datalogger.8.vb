@@ -87,8 +87,8 @@ Partial Public Class MED_Datalogger
                 DeviceName = mySerialPort.ReadLine()
                 SelectedBox = DeviceName
                 ' The first character of the serial number sets text. text decides the protocol
-                ' and, through SelectedBox, the record table.
-                text = SelectedBox(0)
+                ' and, through SelectedBox, the record table. An empty reply leaves text empty.
+                text = Strings.Left(SelectedBox, 1)
                 text1 = SelectedBox
             Loop
         Else
@@ -185,7 +185,7 @@ Partial Public Class MED_Datalogger
                 tries = tries + 1
                 ' After two empty replies to "Log", the transfer ends before any log is read.
                 ' "Exit" takes the tool out of transfer mode.
-                If tries = 2 Then
+                If tries = 2 And DeviceName = "" Then
                     mySerialPort.WriteLine("Exit")
                     Select Case My.Settings.Sprache
                         Case 0
@@ -311,6 +311,8 @@ Partial Public Class MED_Datalogger
                     Dim reader3 As SQLiteDataReader
                     reader3 = cmd3.ExecuteReader
 
+                    ' A log registered without records, for example after a cancel, starts at 1.
+                    LFD = "1"
                     While reader3.Read()
                         Try
                             LFD = reader3("Lfd.Nr.")
@@ -345,8 +347,7 @@ Partial Public Class MED_Datalogger
                 HID = reader5("ID")
             End While
             Try
-                ' LFD still holds the blank from before when the log has no records, and it is not
-                ' reset between logs. If the assignment fails, the download starts at record 1.
+                ' If the assignment fails, the download starts at record 1.
                 currentID = LFD
             Catch ex As Exception
                 currentID = 1
@@ -570,7 +571,7 @@ Partial Public Class MED_Datalogger
                         ReDim quer(15)
                         quer(0) = currentID
                         ' Field 10 is seconds since 1970-01-01.
-                        quer(1) = (New DateTime(1970, 1, 1)).AddSeconds(CInt(fixedText(10))).ToShortDateString()
+                        quer(1) = (New DateTime(1970, 1, 1)).AddSeconds(CInt(fixedText(10))).ToLocalTime().ToShortDateString()
                         quer(2) = (New DateTime(1970, 1, 1)).AddSeconds(CInt(fixedText(10))).ToLocalTime().ToLongTimeString()
                         quer(3) = (CDbl(fixedText(2)) / 1000).ToString("0.000")
                         quer(4) = (CDbl(fixedText(1)) / 1000).ToString("0.000")
@@ -578,8 +579,10 @@ Partial Public Class MED_Datalogger
                         ' 25000 + 1500 is stored as "26.500".
                         quer(5) = ((CDbl(fixedText(2)) + CDbl(fixedText(3))) / 1000).ToString("0.000")
                         quer(6) = ((CDbl(fixedText(2)) + CDbl(fixedText(4))) / 1000).ToString("0.000")
-                        quer(7) = (CDbl(fixedText(5)) / 10).ToString("0.0")
-                        quer(8) = (CDbl(fixedText(6)) / 10).ToString("0.0")
+                        ' Field 5 is the nominal angle, which the angle tolerances are added to,
+                        ' and field 6 the actual angle.
+                        quer(7) = (CDbl(fixedText(6)) / 10).ToString("0.0")
+                        quer(8) = (CDbl(fixedText(5)) / 10).ToString("0.0")
                         quer(9) = ((CDbl(fixedText(5)) + CDbl(fixedText(7))) / 10).ToString("0.0")
                         quer(10) = ((CDbl(fixedText(5)) + CDbl(fixedText(8))) / 10).ToString("0.0")
                         quer(11) = fixedText(11)

@@ -24,7 +24,7 @@ Partial Public Class MED_Datalogger
         Try
             ' Indexing by 1 throws when fewer than two ports are listed, which jumps to the Catch.
             itemClicked = PortWählenToolStripMenuItem.DropDownItems(1)
-            itemClicked = PortWählenToolStripMenuItem.DropDownItems(My.Settings.Com)
+            itemClicked = PortWählenToolStripMenuItem.DropDownItems.Cast(Of ToolStripItem)().First(Function(i) i.Text = My.Settings.Port)
             itemClicked.CheckState = System.Windows.Forms.CheckState.Checked
             mySerialPort.PortName = My.Settings.Port
             ComboBox1.Text = ""

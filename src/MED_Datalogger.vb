@@ -64,8 +64,8 @@ Partial Public Class MED_Datalogger
     Private Sub Form1_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         ' Both pictures are placed from the form's right edge on every resize, with PictureBox2
         ' 110 pixels further left than PictureBox1.
-        PictureBox1.Left = Me.Right - 325
-        PictureBox2.Left = Me.Right - 435
+        PictureBox1.Left = Me.Width - 325
+        PictureBox2.Left = Me.Width - 435
         ' Pictures are hidden in stages as the form narrows. At width 1200, PictureBox2 is hidden
         ' and PictureBox1 stays; below 1150 both are hidden.
         If Size.Width < 1250 Then

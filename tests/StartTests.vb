@@ -38,10 +38,11 @@ Public Class StartTests
     Public Sub ThePicturesFollowTheRightEdgeAndHideWhenTheWindowIsNarrow()
         Using ui As New Ui()
             ui.Run(Sub() ui.Form.WindowState = FormWindowState.Normal)
+            ui.Run(Sub() ui.Form.Left = 200)
             For Each width In {1300, 1200, 1100}
                 ui.Run(Sub() ui.Form.Width = width)
-                Assert.Equal(ui.Form.Right - 325, ui.Form.PictureBox1.Left)
-                Assert.Equal(ui.Form.Right - 435, ui.Form.PictureBox2.Left)
+                Assert.Equal(ui.Form.Width - 325, ui.Form.PictureBox1.Left)
+                Assert.Equal(ui.Form.Width - 435, ui.Form.PictureBox2.Left)
                 Assert.Equal(width >= 1250, ui.Form.PictureBox2.Visible)
                 Assert.Equal(width >= 1150, ui.Form.PictureBox1.Visible)
             Next

@@ -26,6 +26,9 @@ Public Class ToolTests
     Public Sub LoadStoresTheToolItsLogsAndRecordsAndAfterwardsOnlyNewRecords()
         Using tool As New ToolStandIn("M123456", ToolStandIn.Log("LOG1.LOG", {"Drehmoment 100 Nm"}.Concat(Records("M"c, 1, 3)).ToArray()), ToolStandIn.Log("LOG2.LOG", {"Winkel 30°"}.Concat(Records("M"c, 1, 2)).ToArray())),
               ui As New Ui(port:=ToolStandIn.Port)
+            ' The tool is not ready at first: it answers the serial number and log list queries
+            ' once with an empty line.
+            File.WriteAllLines(tool.Memory("busy"), {"Serial", "Log"})
             Load(ui)
             Assert.Equal({"M123456"}, ui.Form.ComboBox1.Items.Cast(Of String)())
             Assert.Equal({"LOG1.LOG", "LOG2.LOG"}, ui.Form.ComboBox2.Items.Cast(Of String)())
@@ -39,9 +42,15 @@ Public Class ToolTests
             Assert.Equal((5.0).ToString("0.0"), stored.Rows(0)("+/- Toleranz (%)"))
             Assert.Equal("Drehmoment 100 Nm", ui.Query("SELECT Bemerkung FROM logs WHERE Name = 'LOG1.LOG'").Rows(0)(0))
 
+            ' LOG2.LOG left registered without records, as a cancel leaves it, and another tool's
+            ' log of the same name.
+            ui.Query("DELETE FROM satz WHERE LID = (SELECT ID FROM logs WHERE Name = 'LOG2.LOG')")
+            ui.Store("M654321", "LOG2.LOG", "", "satz", DatabaseTests.SatzRow(1))
             tool.WriteLog("LOG1.LOG", {"Drehmoment 100 Nm"}.Concat(Records("M"c, 1, 5)).ToArray())
             Load(ui)
-            Assert.Equal(7L, ui.Query("SELECT COUNT(*) FROM satz").Rows(0)(0))
+            Assert.Equal(8L, ui.Query("SELECT COUNT(*) FROM satz").Rows(0)(0))
+            Assert.Equal("LOG2.LOG", ui.Form.ComboBox2.Text)
+            Assert.Equal(2, ui.Form.TransparentDataGridView1.Rows.Count)
             Assert.Equal(5L, ui.Query("SELECT MAX([Lfd.Nr.]) FROM satz s JOIN logs l ON s.LID = l.ID WHERE l.Name = 'LOG1.LOG'").Rows(0)(0))
         End Using
     End Sub
@@ -75,7 +84,8 @@ Public Class ToolTests
 
     <Fact>
     Public Sub TheOtherProtocolLoadsWithAndWithoutTheSerialNumberWhichIsKept()
-        Using tool As New ToolStandIn("X-Wrench", ToolStandIn.Log("STANDARD.LOG", {""}.Concat(Records("X"c, 1, 2)).ToArray())),
+        Using region As New Region(zone:="Pacific/Kiritimati"),
+              tool As New ToolStandIn("X-Wrench", ToolStandIn.Log("STANDARD.LOG", {""}.Concat(Records("X"c, 1, 2)).ToArray())),
               ui As New Ui(port:=ToolStandIn.Port)
             ui.Run(Sub() ui.Form.ComboBox1.Text = "X-Wrench")
             Load(ui)
@@ -83,7 +93,11 @@ Public Class ToolTests
             Assert.Equal(2, stored.Rows.Count)
             Assert.Equal((25.002).ToString("0.000"), stored.Rows(1)("Drehmoment Ist"))
             Assert.Equal((26.5).ToString("0.000"), stored.Rows(1)("+ Toleranz Drehmoment"))
-            Assert.Equal(New Date(2026, 12, 15).ToShortDateString(), stored.Rows(1)("Datum"))
+            Assert.Equal((90.0).ToString("0.0"), stored.Rows(1)("Drehwinkel Soll (°)"))
+            Assert.Equal((90.5).ToString("0.0"), stored.Rows(1)("Drehwinkel Ist (°)"))
+            ' 10:00:02 UTC is just past midnight on the next day at UTC+14.
+            Assert.Equal(New Date(2026, 12, 16).ToShortDateString(), stored.Rows(1)("Datum"))
+            Assert.Equal(New Date(2026, 12, 16, 0, 0, 2).ToLongTimeString(), stored.Rows(1)("Uhrzeit"))
             Assert.Equal("Drehmoment", stored.Rows(1)("Modus"))
 
             ui.Run(Sub() ui.Form.SeriennummerSendenToolStripMenuItem.PerformClick())
@@ -149,6 +163,12 @@ Public Class ToolTests
             ui.Restart()
             ui.Pick("M123456")
             Dim pressed = Ui.Begin(Sub() ui.Form.AlleDateienSchließenToolStripMenuItem.PerformClick())
+            Ui.Press("Cancel", shows:="Logdatei wird NUR vom Gerät gelöscht.")
+            Ui.Finish(pressed)
+            Assert.Equal({"LOG1.LOG", "LOG2.LOG"}, tool.LogNames())
+            Assert.Equal({"LOG1.LOG", "LOG2.LOG"}, ui.Query("SELECT Name FROM logs ORDER BY ID").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()))
+
+            pressed = Ui.Begin(Sub() ui.Form.AlleDateienSchließenToolStripMenuItem.PerformClick())
             Ui.Press("OK", shows:="Logdatei wird NUR vom Gerät gelöscht.")
             Ui.Press("OK", shows:="Datentransfer am Gerät aktivieren!")
             Ui.Finish(pressed)
@@ -164,7 +184,9 @@ Public Class ToolTests
     Public Sub TheClockIsSetOnBothProtocols()
         For Each tool In {"M123456", "X-Wrench"}
             For Each sendSerial In If(tool = "M123456", {False}, {False, True})
-                Using standIn As New ToolStandIn(tool, ToolStandIn.Log("STANDARD.LOG", {""})),
+                ' On a PC with German regional settings.
+                Using region As New Region(culture:="de-DE"),
+                      standIn As New ToolStandIn(tool, ToolStandIn.Log("STANDARD.LOG", {""})),
                       ui As New Ui(port:=ToolStandIn.Port)
                     If sendSerial Then ui.Run(Sub() ui.Form.SeriennummerSendenToolStripMenuItem.PerformClick())
                     ui.Run(Sub() ui.Form.ComboBox1.Text = tool)
@@ -175,6 +197,9 @@ Public Class ToolTests
                     Dim clock As Date
                     Ui.WaitFor(Function() File.Exists(standIn.Memory("clock")) AndAlso Date.TryParse(File.ReadAllText(standIn.Memory("clock")), clock))
                     Assert.InRange(clock, Date.Now.AddSeconds(-10), Date.Now.AddSeconds(1))
+                    ' Every reply has been awaited: none is left over for the next command.
+                    Threading.Thread.Sleep(500)
+                    Assert.Equal(0, ui.Port.BytesToRead)
                 End Using
             Next
         Next

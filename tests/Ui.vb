@@ -21,6 +21,15 @@ Friend NotInheritable Class Ui
         End Get
     End Property
 
+    ''' <summary>
+    ''' The window's serial port.
+    ''' </summary>
+    Friend ReadOnly Property Port As IO.Ports.SerialPort
+        Get
+            Return CType(GetType(MED_Datalogger).GetField("mySerialPort", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Form), IO.Ports.SerialPort)
+        End Get
+    End Property
+
     Private Shared Function StartUiThread() As Control
         Dim marshal As Control = Nothing
         Dim ready As New ManualResetEvent(False)
@@ -77,9 +86,8 @@ Friend NotInheritable Class Ui
         Catch ex As Exception
             Console.WriteLine("The window was closed while a transfer ran.")
         End Try
-        Dim port = CType(GetType(MED_Datalogger).GetField("mySerialPort", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Form), IO.Ports.SerialPort)
         Run(Sub()
-                port.Close()
+                Port.Close()
                 Form.Dispose()
             End Sub)
     End Sub
@@ -275,6 +283,34 @@ Friend NotInheritable Class Ui
     Friend Sub Pick(tool As String, Optional log As String = Nothing)
         Run(Sub() Form.ComboBox1.SelectedIndex = Form.ComboBox1.Items.IndexOf(tool))
         If log IsNot Nothing Then Run(Sub() Form.ComboBox2.SelectedIndex = Form.ComboBox2.Items.IndexOf(log))
+    End Sub
+
+End Class
+
+''' <summary>
+''' Runs the program as on a PC in the time zone and with the regional settings given, until it is
+''' disposed. The culture is the test thread's, which the handlers it starts on the window's thread
+''' take on.
+''' </summary>
+Friend NotInheritable Class Region
+    Implements IDisposable
+
+    Private ReadOnly savedZone As String = Environment.GetEnvironmentVariable("TZ")
+    Private ReadOnly savedCulture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+
+    Friend Sub New(Optional zone As String = Nothing, Optional culture As String = Nothing)
+        If zone IsNot Nothing Then SetZone(zone)
+        If culture IsNot Nothing Then Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(culture)
+    End Sub
+
+    Private Shared Sub SetZone(name As String)
+        Environment.SetEnvironmentVariable("TZ", name)
+        TimeZoneInfo.ClearCachedData()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SetZone(savedZone)
+        Thread.CurrentThread.CurrentCulture = savedCulture
     End Sub
 
 End Class

@@ -9,6 +9,8 @@
 '                oldest first (the second protocol has one log, STANDARD.LOG)
 '   clock        written by Set Time and RTC: the time the tool was set to, yyyy-MM-dd HH:mm:ss
 '   firmware.bin written by Update: the image received
+'   busy         optional: commands, one a line, that the tool answers once with an empty line,
+'                as a tool that is not ready yet does
 Imports System.IO
 Imports System.Text
 
@@ -50,9 +52,9 @@ Module Tool
         While command IsNot Nothing
             Select Case command
                 Case "Serial"
-                    Send(serial)
+                    Send(If(NotReady(command), "", serial))
                 Case "Log"
-                    Send(String.Concat(LogNames().Select(Function(name) name & ",")))
+                    Send(If(NotReady(command), "", String.Concat(LogNames().Select(Function(name) name & ","))))
                 Case "giveID"
                     Send(Records(ReceiveLine()).Count.ToString())
                 Case "giveSet"
@@ -128,9 +130,14 @@ Module Tool
                 Case "GJD"
                     Send(prefix & log(log.Count - Integer.Parse(parts(1))))
                 Case "RTC"
-                    Dim seconds As Long = Long.Parse(parts(1).Split("."c)(0))
-                    SetClock(DateTimeOffset.FromUnixTimeSeconds(seconds).LocalDateTime)
-                    Send(prefix & "RTC OK")
+                    ' The seconds have a decimal point; a decimal comma makes a third field.
+                    If parts.Length = 2 Then
+                        Dim seconds As Long = Long.Parse(parts(1).Split("."c)(0))
+                        SetClock(DateTimeOffset.FromUnixTimeSeconds(seconds).LocalDateTime)
+                        Send(prefix & "RTC OK")
+                    Else
+                        Send(prefix & "RTC ERR")
+                    End If
                 Case "DJD"
                     Dim settings As String = File.ReadLines(LogFile("STANDARD.LOG")).First()
                     File.WriteAllText(LogFile("STANDARD.LOG"), settings & vbLf)
@@ -139,6 +146,18 @@ Module Tool
             line = ReceiveLine()
         End While
     End Sub
+
+    ''' <summary>
+    ''' True once for each command that the file busy names, which is then taken from it.
+    ''' </summary>
+    Private Function NotReady(command As String) As Boolean
+        Dim busy As String = Path.Combine(folder, "busy")
+        If Not File.Exists(busy) Then Return False
+        Dim commands As List(Of String) = File.ReadAllLines(busy).ToList()
+        If Not commands.Remove(command) Then Return False
+        File.WriteAllLines(busy, commands)
+        Return True
+    End Function
 
     Private Function LogNames() As IEnumerable(Of String)
         Return Directory.GetFiles(LogFolder).Select(AddressOf Path.GetFileName).OrderBy(Function(name) name, StringComparer.Ordinal)
