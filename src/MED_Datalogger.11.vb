@@ -402,11 +402,7 @@ Partial Public Class MED_Datalogger
             Case 2
                 msg = MsgBox("Le fichier seul sera supprimé de l'outil.", MsgBoxStyle.OkCancel)
         End Select
-        ' Cancel ends here, before any log is closed.
-        If msg <> 1 Then
-            all = 0
-            Exit Sub
-        End If
+        ' Only OK connects and closes the logs; Cancel closes none.
         If msg = 1 Then
 
             Select Case My.Settings.Sprache
@@ -426,15 +422,15 @@ Partial Public Class MED_Datalogger
             Label1.Visible = True
             Label1.Update()
 
-        End If
-        ' The count is read once before the loop, so the loop does not see items added or removed
-        ' by Button2_Click_1.
-        Dim ditems As Integer = ComboBox2.Items.Count
+            ' The count is read once before the loop, so the loop does not see items added or
+            ' removed by Button2_Click_1.
+            Dim ditems As Integer = ComboBox2.Items.Count
 
-        For i As Integer = ditems To 1 Step -1
-            ComboBox2.SelectedIndex = i - 1
-            Button2_Click_1(e, e)
-        Next
+            For i As Integer = ditems To 1 Step -1
+                ComboBox2.SelectedIndex = i - 1
+                Button2_Click_1(e, e)
+            Next
+        End If
 
         all = 0
 
