@@ -35,6 +35,7 @@ Partial Public Class MED_Datalogger
         While readert.Read
             IDT = readert("ID")
         End While
+        readert.Close()
         ' Remarks are matched on both log name and tool ID, so same-named logs of other tools add
         ' nothing here.
         query = "SELECT * FROM logs WHERE Name = @name AND TID = @tid"
@@ -56,6 +57,7 @@ Partial Public Class MED_Datalogger
             End Try
 
         End While
+        readerkl.Close()
         ' Matched on name and tool ID like the remarks, so same-named logs of other tools are
         ' never shown.
         query = "SELECT * FROM logs WHERE Name= @name AND TID = @tid"
@@ -67,6 +69,7 @@ Partial Public Class MED_Datalogger
         While readerl.Read
             LogId = readerl("ID")
         End While
+        readerl.Close()
         ' The first character of the tool name picks the record table and the heading set in x.
         ' The tests are separate Ifs, not ElseIf, but each letter satisfies at most one, so their
         ' order does not matter. For example, "S12" starts with "S", so x = 3 and rows come from

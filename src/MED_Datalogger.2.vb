@@ -349,6 +349,7 @@ Partial Public Class MED_Datalogger
         While reader.Read()
             ComboBox1.Items.Add(reader.Item("tool"))
         End While
+        reader.Close()
         m_dbConnection.Close()
 
     End Sub
@@ -408,6 +409,7 @@ Partial Public Class MED_Datalogger
             While reader.Read
                 ri = reader.Item("ID")
             End While
+            reader.Close()
 
             ' The second lookup goes by ID, so the description comes from the same row whose ID
             ' filters the logs.
@@ -426,6 +428,7 @@ Partial Public Class MED_Datalogger
 
                 End Try
             End While
+            reader1.Close()
 
             ' SQLite table names are case-insensitive, so Logs matches the logs table created at
             ' load.
@@ -439,6 +442,7 @@ Partial Public Class MED_Datalogger
 
                 ComboBox2.Items.Add(reader2.Item("Name"))
             End While
+            reader2.Close()
 
             m_dbConnection.Close()
 

@@ -41,6 +41,7 @@ Partial Public Class MED_Datalogger
             While result.Read()
                 val = result("ID")
             End While
+            result.Close()
             ' Logs are identified by name together with the owning tool's ID, so two tools may
             ' have logs with the same name.
             sql = "SELECT * FROM logs WHERE Name = @name AND TID = @tid"
@@ -62,6 +63,7 @@ Partial Public Class MED_Datalogger
                 End Try
 
             End While
+            result.Close()
 
             ' The same lookup runs again to get the log's ID. As with the tool, the last matching
             ' row wins, and valx stays Nothing when no log matches.
@@ -74,6 +76,7 @@ Partial Public Class MED_Datalogger
             While result.Read
                 valx = result("ID")
             End While
+            result.Close()
             Dim rowstrg As Integer
             ' Text(0) needs a non-empty tool name. With an empty ComboBox1 it throws here, outside
             ' any Try, before the connection is closed. The letter test is case-sensitive, so a

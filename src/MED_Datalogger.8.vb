@@ -283,6 +283,7 @@ Partial Public Class MED_Datalogger
                     While reader4.Read()
                         iID = reader4("ID")
                     End While
+                    reader4.Close()
 
                     ' The record table follows the tool letter: M/V satz, A/B satzmad, S satzmsd,
                     ' H satzhem. Any other letter uses satzstahlwille.
@@ -323,6 +324,7 @@ Partial Public Class MED_Datalogger
                         ' value that cannot be read counts as 1, so the download resumes at 2.
                         LFD = CInt(LFD) + 1
                     End While
+                    reader3.Close()
 
 
                 Else
@@ -346,6 +348,7 @@ Partial Public Class MED_Datalogger
             While reader5.Read()
                 HID = reader5("ID")
             End While
+            reader5.Close()
             Try
                 ' If the assignment fails, the download starts at record 1.
                 currentID = LFD

@@ -54,6 +54,7 @@ Partial Public Class MED_Datalogger
         While reader.Read
             ID = CStr(reader("ID"))
         End While
+        reader.Close()
         sql = "SELECT * FROM tools WHERE ID = @ID"
         command = New SQLiteCommand(sql, cnn)
         command.Parameters.AddWithValue("@ID", ID)
@@ -68,6 +69,7 @@ Partial Public Class MED_Datalogger
             Catch ex As Exception
             End Try
         End While
+        reader.Close()
 
         sql = "SELECT * FROM Logs WHERE TID= @ID"
         command = New SQLiteCommand(sql, cnn)
@@ -78,6 +80,7 @@ Partial Public Class MED_Datalogger
         While reader.Read
             ComboBox2.Items.Add(reader("Name"))
         End While
+        reader.Close()
         cnn.Close()
     End Sub
 
