@@ -1,6 +1,6 @@
 ' Stand-in for GemBox.Spreadsheet, which no registry here serves: only the members that
-' MED_Datalogger.6.vb and MED_Datalogger.12.vb call. The .xlsx files are written by ClosedXML and
-' the .pdf files by PdfPig (see ExcelFile.vb).
+' MED_Datalogger.XlsxAndCsvExport.vb and MED_Datalogger.PdfExportAndFirmware.vb call. The .xlsx
+' files are written by ClosedXML and the .pdf files by PdfPig (see ExcelFile.vb).
 
 ''' <summary>
 ''' Licence of the library. The first key set stays; a later one is ignored. Only the published

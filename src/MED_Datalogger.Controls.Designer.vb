@@ -49,4 +49,6 @@ Partial Class MED_Datalogger
     Friend WithEvents AlleInpdfToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents KopfdatenÄndernToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents FenviviaToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SeriennummerSendenToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents FrenchToolStripMenuItem As ToolStripMenuItem
 End Class
