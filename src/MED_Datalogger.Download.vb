@@ -55,7 +55,7 @@ Partial Public Class MED_Datalogger
         If mySerialPort.IsOpen = True Then mySerialPort.Close()
         If Not (mySerialPort.IsOpen = True) Then
             mySerialPort.Open()
-            If text = "A" Or text = "B" Or text = "H" Or text = "V" Or text = "M" Or text = "S" Or text = "" Then
+            If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
                 ' Lines before "Ok" are discarded.
                 Do Until DeviceName = "Ok"
                     DeviceName = mySerialPort.ReadLine()
@@ -78,7 +78,7 @@ Partial Public Class MED_Datalogger
                 Me.Invoke(Sub() Label1.Update())
         End Select
         DeviceName = ""
-        If text = "A" Or text = "B" Or text = "H" Or text = "V" Or text = "M" Or text = "S" Or text = "" Then
+        If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
             ' Only a reply of exactly 7 characters is accepted as the serial number. Other replies
             ' cause "Serial" to be sent again.
             Do Until DeviceName.Length = 7
@@ -86,16 +86,17 @@ Partial Public Class MED_Datalogger
                 DeviceName = ""
                 DeviceName = mySerialPort.ReadLine()
                 SelectedBox = DeviceName
-                ' The first character of the serial number sets text. text decides the protocol
-                ' and, through SelectedBox, the record table. An empty reply leaves text empty.
-                text = Strings.Left(SelectedBox, 1)
-                text1 = SelectedBox
+                ' The first character of the serial number sets toolFamily. toolFamily decides the
+                ' protocol and, through SelectedBox, the record table. An empty reply leaves
+                ' toolFamily empty.
+                toolFamily = Strings.Left(SelectedBox, 1)
+                serialNumber = SelectedBox
             Loop
         Else
-            ' When text is not one of these letters, the serial number kept in text1 from an
-            ' earlier run is used instead of querying the tool.
-            DeviceName = text1
-            SelectedBox = text1
+            ' When toolFamily is not one of these letters, the serial number kept in serialNumber
+            ' from an earlier run is used instead of querying the tool.
+            DeviceName = serialNumber
+            SelectedBox = serialNumber
         End If
 
 
@@ -170,7 +171,7 @@ Partial Public Class MED_Datalogger
         ' not fit.
         Dim LogFiles(200) As String
         Dim LFD = " "
-        If text = "A" Or text = "B" Or text = "H" Or text = "V" Or text = "M" Or text = "S" Or text = "" Then
+        If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
 
             Dim tries As Integer = 0
             Do Until DeviceName <> ""
@@ -237,7 +238,7 @@ Partial Public Class MED_Datalogger
         ' entries, so i = 3 and only indices 0 and 1 are read.
         While SelectedLogIndex < i - 1 And stopclick = False
             Dim LogDate As String = ""
-            If text = "A" Or text = "B" Or text = "H" Or text = "V" Or text = "M" Or text = "S" Or text = "" Then
+            If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
 
                 ' The 20 ms gap separates the command from the log name. The reply bounds the
                 ' record loop through vorhandeneSatze.
@@ -251,7 +252,7 @@ Partial Public Class MED_Datalogger
                 If SeriennummerSendenToolStripMenuItem.Checked Then
                     ' With the menu item checked, every command is prefixed with the serial
                     ' number, and the serial number is stripped from the reply.
-                    mySerialPort.WriteLine(text1 + "GNJ")
+                    mySerialPort.WriteLine(serialNumber + "GNJ")
                 Else
                     mySerialPort.WriteLine("GNJ")
 
@@ -260,7 +261,7 @@ Partial Public Class MED_Datalogger
                 Do Until DeviceName <> ""
                     DeviceName = mySerialPort.ReadLine()
                 Loop
-                DeviceName = DeviceName.Replace(text1, "")
+                DeviceName = DeviceName.Replace(serialNumber, "")
                 LogDate = DeviceName
                 vorhandeneSatze = LogDate
                 SelectedLog = "STANDARD.LOG"
@@ -303,7 +304,7 @@ Partial Public Class MED_Datalogger
 
                         query = "SELECT * FROM satzhem WHERE LID = @p0 ORDER BY [Lfd.Nr.] DESC LIMIT 1"
                     End If
-                    If Not (text = "A" Or text = "B" Or text = "H" Or text = "V" Or text = "M" Or text = "S" Or text = "") Then
+                    If Not (toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "") Then
                         query = "SELECT * FROM satzstahlwille WHERE LID = @p0 ORDER BY [Lfd.Nr.] DESC LIMIT 1"
                     End If
                     Dim cmd3 As SQLiteCommand
@@ -356,7 +357,7 @@ Partial Public Class MED_Datalogger
                 currentID = 1
             End Try
             DeviceName = " "
-            If text = "A" Or text = "B" Or text = "H" Or text = "V" Or text = "M" Or text = "S" Or text = "" Then
+            If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
                 ' Each step waits for "Ok" before the next is sent. The line after the final "Ok"
                 ' is stored as the log's Bemerkung.
                 mySerialPort.WriteLine("giveSet")
@@ -440,7 +441,7 @@ Partial Public Class MED_Datalogger
                 Me.Invoke(Sub() Label4.Update())
                 DeviceName = " "
 
-                If text = "A" Or text = "B" Or text = "H" Or text = "V" Or text = "M" Or text = "S" Or text = "" Then
+                If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
 
                     ' The handshake is command, log name, record number, each acknowledged with
                     ' "Ok". The line after the last "Ok" is the record itself.
@@ -476,7 +477,7 @@ Partial Public Class MED_Datalogger
 
 
                     If SeriennummerSendenToolStripMenuItem.Checked Then
-                        mySerialPort.WriteLine(text1 + "GJD," + currentFormatted.ToString("D3"))
+                        mySerialPort.WriteLine(serialNumber + "GJD," + currentFormatted.ToString("D3"))
                     Else
                         mySerialPort.WriteLine("GJD," + currentFormatted.ToString("D3"))
 
@@ -486,7 +487,7 @@ Partial Public Class MED_Datalogger
                     Do Until DeviceName <> ""
                         DeviceName = mySerialPort.ReadLine()
                     Loop
-                    DeviceName = DeviceName.Replace(text1, "")
+                    DeviceName = DeviceName.Replace(serialNumber, "")
 
                 End If
 
@@ -569,7 +570,7 @@ Partial Public Class MED_Datalogger
                     End If
 
 
-                    If Not (text = "A" Or text = "B" Or text = "H" Or text = "V" Or text = "M" Or text = "S" Or text = "") Then
+                    If Not (toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "") Then
                         Dim quer As String()
                         ReDim quer(15)
                         quer(0) = currentID
@@ -637,8 +638,8 @@ Partial Public Class MED_Datalogger
         Me.Invoke(Sub() Button4.Visible = False)
         Me.Invoke(Sub() Label4.Visible = False)
 
-        Me.Invoke(Sub() RefreshBox(text1))
-        Me.Invoke(Sub() RefreshLog(ComboBox2.Items(ComboBox2.Items.Count - 1), text1))
+        Me.Invoke(Sub() RefreshBox(serialNumber))
+        Me.Invoke(Sub() RefreshLog(ComboBox2.Items(ComboBox2.Items.Count - 1), serialNumber))
 
         Me.Invoke(Sub() Label1.Visible = False)
         Me.Invoke(Sub() Label4.Visible = False)
@@ -664,21 +665,21 @@ Partial Public Class MED_Datalogger
     End Sub
 
     ''' <summary>
-    ''' Shows the connected tool (text1) in the tool box and names it in Label1.
+    ''' Shows the connected tool (serialNumber) in the tool box and names it in Label1.
     ''' </summary>
     Private Sub updateToolBox()
-        ComboBox1.Text = text1
-        Label1.Text = "Gerät " & text1 & " verbunden"
+        ComboBox1.Text = serialNumber
+        Label1.Text = "Gerät " & serialNumber & " verbunden"
     End Sub
 
     Private Sub updateToolBox_En()
-        ComboBox1.Text = text1
-        Label1.Text = "Tool " & text1 & " connected"
+        ComboBox1.Text = serialNumber
+        Label1.Text = "Tool " & serialNumber & " connected"
     End Sub
 
     Private Sub updateToolBox_Fr()
-        ComboBox1.Text = text1
-        Label1.Text = "Outil " & text1 & " connecté"
+        ComboBox1.Text = serialNumber
+        Label1.Text = "Outil " & serialNumber & " connecté"
     End Sub
 
     Private Function CreateParameterCommand(query As String, conn As SQLiteConnection, ParamArray values() As String) As SQLiteCommand

@@ -31,16 +31,17 @@ Partial Public Class MED_Datalogger
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
         Try
-            ' The first character of the selection goes to text and the whole selection to text1.
-            ' An empty selection makes Text(0) throw, and text is then left empty.
-            text = CStr(ComboBox1.Text(0))
-            text1 = ComboBox1.Text
-            ' A selection starting with "G" also leaves text empty.
+            ' The first character of the selection goes to toolFamily and the whole selection to
+            ' serialNumber. An empty selection makes Text(0) throw, and toolFamily is then left
+            ' empty.
+            toolFamily = CStr(ComboBox1.Text(0))
+            serialNumber = ComboBox1.Text
+            ' A selection starting with "G" also leaves toolFamily empty.
             If CStr(ComboBox1.Text(0)) = "G" Then
-                text = ""
+                toolFamily = ""
             End If
         Catch ex As Exception
-            text = ""
+            toolFamily = ""
         End Try
         Button4.Visible = True
         ' A click while a transfer runs starts nothing new, though Button4 is still shown.

@@ -327,16 +327,16 @@ Private Sub PdfToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles
         ' lets Convert.ToChar(byte) below send every firmware byte unchanged.
         mySerialPort.Encoding = System.Text.Encoding.GetEncoding(28591)
 
-        Dim text1 As String
+        Dim reply As String
 
-        text1 = Nothing
+        reply = Nothing
         If mySerialPort.IsOpen = False Then mySerialPort.Open()
 
         ' The exchange runs in a fixed order: wait for "Ok", send "Update", wait for "Ok", send
         ' the length as a text line, wait for "Ok", then send chunks, each followed by "Ok". Any
         ' line other than exactly "Ok" is read and discarded.
-        Do While text1 <> "Ok"
-            text1 = mySerialPort.ReadLine()
+        Do While reply <> "Ok"
+            reply = mySerialPort.ReadLine()
         Loop
 
         Dim DataBinary As BinaryReader
@@ -351,17 +351,17 @@ Private Sub PdfToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles
 
         mySerialPort.WriteLine("Update")
 
-        text1 = ""
-        Do While text1 <> "Ok"
-            text1 = mySerialPort.ReadLine()
+        reply = ""
+        Do While reply <> "Ok"
+            reply = mySerialPort.ReadLine()
         Loop
 
         Thread.Sleep(100)
         mySerialPort.WriteLine(BinaryLength)
 
-        text1 = ""
-        Do While text1 <> "Ok"
-            text1 = mySerialPort.ReadLine()
+        reply = ""
+        Do While reply <> "Ok"
+            reply = mySerialPort.ReadLine()
         Loop
 
         Thread.Sleep(100)
@@ -388,9 +388,9 @@ Private Sub PdfToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles
             ' Ends each chunk with the port's NewLine before waiting for the acknowledgement.
             mySerialPort.WriteLine("")
 
-            text1 = ""
-            Do While text1 <> "Ok"
-                text1 = mySerialPort.ReadLine()
+            reply = ""
+            Do While reply <> "Ok"
+                reply = mySerialPort.ReadLine()
             Loop
 
 

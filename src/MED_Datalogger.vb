@@ -6,8 +6,8 @@ Partial Public Class MED_Datalogger
     Dim mySerialPort As New IO.Ports.SerialPort
     Dim currentID As Integer
     Dim vorhandeneSatze As Integer
-    Public text As String
-    Public text1 As String
+    Public toolFamily As String
+    Public serialNumber As String
     Dim printDialog As New PrintDialog
     Dim arrColumnLefts As New ArrayList
     Dim arrColumnWidths As New ArrayList
