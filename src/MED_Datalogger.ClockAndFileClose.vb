@@ -45,7 +45,7 @@ Partial Public Class MED_Datalogger
             mySerialPort.DataBits = 8
             mySerialPort.Handshake = System.IO.Ports.Handshake.None
             mySerialPort.ReadTimeout = 10000
-            Dim Fehler As String = Nothing
+            Dim reply As String = Nothing
 
             Try
                 If mySerialPort.IsOpen <> True Then
@@ -58,8 +58,8 @@ Partial Public Class MED_Datalogger
                         ' After opening, the device announces itself with a line "Ok". ReadLine
                         ' throws after the 10 s ReadTimeout, and the Catch below reports that as
                         ' no connection.
-                        While (Fehler <> "Ok")
-                            Fehler = mySerialPort.ReadLine()
+                        While (reply <> "Ok")
+                            reply = mySerialPort.ReadLine()
                         End While
                     End If
                 End If
@@ -67,22 +67,22 @@ Partial Public Class MED_Datalogger
                 Thread.Sleep(1000)
                 If ComboBox1.Text(0) = "A" Or ComboBox1.Text(0) = "B" Or ComboBox1.Text(0) = "H" Or ComboBox1.Text(0) = "V" Or ComboBox1.Text(0) = "M" Or ComboBox1.Text(0) = "S" Or ComboBox1.Text(0) = "" Then
                     ' Reset so the "Ok" of the connect wait does not count as the reply to Set Time.
-                    Fehler = ""
+                    reply = ""
                     mySerialPort.WriteLine("Set Time")
 
-                    While (Fehler <> "Ok")
-                        Fehler = mySerialPort.ReadLine()
+                    While (reply <> "Ok")
+                        reply = mySerialPort.ReadLine()
                     End While
 
-                    ' Reset is required. Fehler still holds "Ok" from the previous loop, and
+                    ' Reset is required. reply still holds "Ok" from the previous loop, and
                     ' without the reset the next wait would be skipped.
-                    Fehler = ""
+                    reply = ""
                     ' Fields go out without zero padding. For example, day 5, hour 9, minute 7 and
                     ' second 3 are sent as "5", "9", "7", "3", giving "5,<month>,<year>,9,7,3;".
                     mySerialPort.WriteLine(RTCtag + "," + RTCmon + "," + RTCyr + "," + RTCstd + "," + RTCmin + "," + RTCsek + ";")
 
-                    While (Fehler <> "Ok")
-                        Fehler = mySerialPort.ReadLine()
+                    While (reply <> "Ok")
+                        reply = mySerialPort.ReadLine()
 
                     End While
                 Else
@@ -100,14 +100,14 @@ Partial Public Class MED_Datalogger
                         mySerialPort.WriteLine("RTC" + "," & now.ToString(Globalization.CultureInfo.InvariantCulture))
 
                     End If
-                    Fehler = ""
+                    reply = ""
                     ' This protocol takes any non-empty reply as the answer instead of waiting for
                     ' "Ok".
-                    While (Fehler = "")
-                        Fehler = mySerialPort.ReadLine()
+                    While (reply = "")
+                        reply = mySerialPort.ReadLine()
                     End While
                     ' The reply to "RTC" is only written to the console.
-                    Console.WriteLine((Fehler))
+                    Console.WriteLine((reply))
 
                 End If
 
@@ -163,8 +163,8 @@ Partial Public Class MED_Datalogger
 
             If Msg = MsgBoxResult.Ok Or all = 1 Then
 
-                Dim comboxt1 As String
-                Dim comboxt2 As String
+                Dim selectedTool As String
+                Dim selectedLog As String
 
 
                 ' If the port is already open from an earlier operation, the settings and the
@@ -194,14 +194,14 @@ Partial Public Class MED_Datalogger
                     mySerialPort.DataBits = 8
                     mySerialPort.Handshake = System.IO.Ports.Handshake.None
                     mySerialPort.ReadTimeout = 10000
-                    Dim Fehler As String = Nothing
+                    Dim reply As String = Nothing
 
                     Try
 
                         mySerialPort.Open()
                         If ComboBox1.Text(0) = "A" Or ComboBox1.Text(0) = "B" Or ComboBox1.Text(0) = "H" Or ComboBox1.Text(0) = "V" Or ComboBox1.Text(0) = "M" Or ComboBox1.Text(0) = "S" Or ComboBox1.Text(0) = "" Then
-                            While (Fehler <> "Ok")
-                                Fehler = mySerialPort.ReadLine()
+                            While (reply <> "Ok")
+                                reply = mySerialPort.ReadLine()
                             End While
                         End If
 
@@ -218,7 +218,7 @@ Partial Public Class MED_Datalogger
 
                             ' The reply to "Serial" is read and not used.
                             mySerialPort.WriteLine("Serial")
-                            Fehler = mySerialPort.ReadLine()
+                            reply = mySerialPort.ReadLine()
                         End If
 
 
@@ -238,8 +238,8 @@ Partial Public Class MED_Datalogger
 
                 ' The texts are taken before the database work because ComboBox2.Text is cleared
                 ' when the list is reloaded.
-                comboxt1 = ComboBox1.Text
-                comboxt2 = ComboBox2.Text
+                selectedTool = ComboBox1.Text
+                selectedLog = ComboBox2.Text
 
                 Try
                     If My.Settings.Sprache = 0 Then
@@ -259,9 +259,9 @@ Partial Public Class MED_Datalogger
 
                     'ID des Tool ermitteln
                     Dim query As String = "SELECT * FROM tools WHERE Tool= @Tool"
-                    Dim commant As New SQLiteCommand(query, dbConnection)
-                    commant.Parameters.AddWithValue("@Tool", comboxt1)
-                    Dim reader As SQLiteDataReader = commant.ExecuteReader()
+                    Dim command As New SQLiteCommand(query, dbConnection)
+                    command.Parameters.AddWithValue("@Tool", selectedTool)
+                    Dim reader As SQLiteDataReader = command.ExecuteReader()
                     Dim TID As String = Nothing
                     ' If several tools match, the last row wins. If none match, TID stays Nothing.
                     While reader.Read()
@@ -270,10 +270,10 @@ Partial Public Class MED_Datalogger
                     End While
 
                     query = "SELECT * FROM logs WHERE Name = @Name AND TID = @TID"
-                    commant = New SQLiteCommand(query, dbConnection)
-                    commant.Parameters.AddWithValue("@Name", comboxt2)
-                    commant.Parameters.AddWithValue("@TID", TID)
-                    reader = commant.ExecuteReader()
+                    command = New SQLiteCommand(query, dbConnection)
+                    command.Parameters.AddWithValue("@Name", selectedLog)
+                    command.Parameters.AddWithValue("@TID", TID)
+                    reader = command.ExecuteReader()
                     Dim ID As String = Nothing
 
                     'ID des Logs ermitteln
@@ -291,9 +291,9 @@ Partial Public Class MED_Datalogger
                     ' Geschlossen then stays Nothing, which VB compares as "", so the device
                     ' delete below still runs.
                     query = "SELECT * FROM logs WHERE ID = @ID"
-                    Dim commant1 As New SQLiteCommand(query, dbConnection)
-                    commant1.Parameters.AddWithValue("@ID", ID)
-                    Dim reader1 As SQLiteDataReader = commant1.ExecuteReader()
+                    Dim command1 As New SQLiteCommand(query, dbConnection)
+                    command1.Parameters.AddWithValue("@ID", ID)
+                    Dim reader1 As SQLiteDataReader = command1.ExecuteReader()
                     Dim Geschlossen As String = Nothing
 
                     'geschlossen?
@@ -317,15 +317,15 @@ Partial Public Class MED_Datalogger
                             Thread.Sleep(100)
 
                             mySerialPort.WriteLine("Delete")
-                            Dim Fehler As String = " "
-                            While (Fehler <> "Ok")
-                                Fehler = mySerialPort.ReadLine()
+                            Dim reply As String = " "
+                            While (reply <> "Ok")
+                                reply = mySerialPort.ReadLine()
                             End While
 
                             mySerialPort.WriteLine(ComboBox2.Text)
-                            Fehler = ""
-                            While (Fehler <> "Ok")
-                                Fehler = mySerialPort.ReadLine()
+                            reply = ""
+                            While (reply <> "Ok")
+                                reply = mySerialPort.ReadLine()
 
                             End While
 
@@ -338,9 +338,9 @@ Partial Public Class MED_Datalogger
                                 mySerialPort.WriteLine("DJD")
 
                             End If
-                            Dim Fehler As String = ""
-                            While (Fehler = "")
-                                Fehler = mySerialPort.ReadLine()
+                            Dim reply As String = ""
+                            While (reply = "")
+                                reply = mySerialPort.ReadLine()
                             End While
 
                         End If
@@ -349,9 +349,9 @@ Partial Public Class MED_Datalogger
                     ' The tool, the log and the closed flag are read again after the device step.
                     ' The rename below runs only for a row not yet marked "G".
                     query = "SELECT * FROM tools WHERE Tool= @Tool"
-                    commant = New SQLiteCommand(query, dbConnection)
-                    commant.Parameters.AddWithValue("@Tool", comboxt1)
-                    reader = commant.ExecuteReader()
+                    command = New SQLiteCommand(query, dbConnection)
+                    command.Parameters.AddWithValue("@Tool", selectedTool)
+                    reader = command.ExecuteReader()
 
 
                     While reader.Read()
@@ -359,10 +359,10 @@ Partial Public Class MED_Datalogger
                     End While
 
                     query = "SELECT * FROM logs WHERE Name = @Name AND TID = @TID"
-                    commant = New SQLiteCommand(query, dbConnection)
-                    commant.Parameters.AddWithValue("@Name", comboxt2)
-                    commant.Parameters.AddWithValue("@TID", TID)
-                    reader = commant.ExecuteReader()
+                    command = New SQLiteCommand(query, dbConnection)
+                    command.Parameters.AddWithValue("@Name", selectedLog)
+                    command.Parameters.AddWithValue("@TID", TID)
+                    reader = command.ExecuteReader()
 
 
                     While reader.Read()
@@ -375,9 +375,9 @@ Partial Public Class MED_Datalogger
                     End While
 
                     query = "SELECT * FROM logs WHERE ID = @ID"
-                    commant = New SQLiteCommand(query, dbConnection)
-                    commant.Parameters.AddWithValue("@ID", ID)
-                    reader = commant.ExecuteReader()
+                    command = New SQLiteCommand(query, dbConnection)
+                    command.Parameters.AddWithValue("@ID", ID)
+                    reader = command.ExecuteReader()
 
                     Geschlossen = Nothing
                     While reader.Read()
@@ -397,24 +397,24 @@ Partial Public Class MED_Datalogger
                         'Von selbst geschlossen
                         'Log umbenennen
                         query = ("UPDATE logs SET Name = Name || '_' || @Datum || '_G' WHERE ID=@ID")
-                        commant = New SQLiteCommand(query, dbConnection)
-                        commant.Parameters.AddWithValue("@Datum", CStr(Date.Now))
-                        commant.Parameters.AddWithValue("@ID", ID)
-                        commant.ExecuteNonQuery()
+                        command = New SQLiteCommand(query, dbConnection)
+                        command.Parameters.AddWithValue("@Datum", CStr(Date.Now))
+                        command.Parameters.AddWithValue("@ID", ID)
+                        command.ExecuteNonQuery()
 
                         ' This "G" flag makes the check before the device step skip the delete on
                         ' later presses.
                         query = ("UPDATE logs SET Geschlossen = '" + "G" + "'" + "WHERE ID= @ID")
-                        commant = New SQLiteCommand(query, dbConnection)
-                        commant.Parameters.AddWithValue("@ID", ID)
-                        commant.ExecuteNonQuery()
+                        command = New SQLiteCommand(query, dbConnection)
+                        command.Parameters.AddWithValue("@ID", ID)
+                        command.ExecuteNonQuery()
 
 
                         'Logs anzeigen
                         query = "SELECT * FROM Logs WHERE TID= @TID"
-                        commant = New SQLiteCommand(query, dbConnection)
-                        commant.Parameters.AddWithValue("@TID", TID)
-                        reader = commant.ExecuteReader()
+                        command = New SQLiteCommand(query, dbConnection)
+                        command.Parameters.AddWithValue("@TID", TID)
+                        reader = command.ExecuteReader()
 
                         ' The list is reloaded with every log of this tool, including renamed,
                         ' closed ones.

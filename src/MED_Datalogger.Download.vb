@@ -16,7 +16,7 @@ Partial Public Class MED_Datalogger
         stopclick = False
         Dim SelectedBox As String = ""
         Dim SelectedLog As String = ""
-        Dim DeviceName As String
+        Dim reply As String
         Select Case My.Settings.Sprache
             Case 0
 
@@ -49,7 +49,7 @@ Partial Public Class MED_Datalogger
         mySerialPort.Handshake = Handshake.None
         mySerialPort.ReadTimeout = 10000
 
-        DeviceName = Nothing
+        reply = Nothing
         ' The port settings above only take effect on Open, so an open port is closed and reopened
         ' with them.
         If mySerialPort.IsOpen = True Then mySerialPort.Close()
@@ -57,8 +57,8 @@ Partial Public Class MED_Datalogger
             mySerialPort.Open()
             If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
                 ' Lines before "Ok" are discarded.
-                Do Until DeviceName = "Ok"
-                    DeviceName = mySerialPort.ReadLine()
+                Do Until reply = "Ok"
+                    reply = mySerialPort.ReadLine()
                 Loop
             End If
 
@@ -77,15 +77,15 @@ Partial Public Class MED_Datalogger
                 Me.Invoke(Sub() Label1.Visible = True)
                 Me.Invoke(Sub() Label1.Update())
         End Select
-        DeviceName = ""
+        reply = ""
         If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
             ' Only a reply of exactly 7 characters is accepted as the serial number. Other replies
             ' cause "Serial" to be sent again.
-            Do Until DeviceName.Length = 7
+            Do Until reply.Length = 7
                 mySerialPort.WriteLine("Serial")
-                DeviceName = ""
-                DeviceName = mySerialPort.ReadLine()
-                SelectedBox = DeviceName
+                reply = ""
+                reply = mySerialPort.ReadLine()
+                SelectedBox = reply
                 ' The first character of the serial number sets toolFamily. toolFamily decides the
                 ' protocol and, through SelectedBox, the record table. An empty reply leaves
                 ' toolFamily empty.
@@ -95,7 +95,7 @@ Partial Public Class MED_Datalogger
         Else
             ' When toolFamily is not one of these letters, the serial number kept in serialNumber
             ' from an earlier run is used instead of querying the tool.
-            DeviceName = serialNumber
+            reply = serialNumber
             SelectedBox = serialNumber
         End If
 
@@ -108,7 +108,7 @@ Partial Public Class MED_Datalogger
 
         conn.Open()
         Dim query As String = "SELECT * FROM tools WHERE tool=@p0"
-        Using toolReader = CreateParameterCommand(query, conn, DeviceName).ExecuteReader()
+        Using toolReader = CreateParameterCommand(query, conn, reply).ExecuteReader()
 
 
             If toolReader.HasRows Then
@@ -126,7 +126,7 @@ Partial Public Class MED_Datalogger
             Else
                 ' A new tool gets its serial number as its initial Bezeichnung.
                 Dim query0 As String = "INSERT INTO tools (Tool, Bezeichnung) VALUES (@p0, @p1)"
-                Dim cmd0 = CreateParameterCommand(query0, conn, DeviceName, DeviceName)
+                Dim cmd0 = CreateParameterCommand(query0, conn, reply, reply)
                 cmd0.ExecuteNonQuery()
 
                 query = "SELECT * FROM tools order by ID"
@@ -156,13 +156,13 @@ Partial Public Class MED_Datalogger
         ' toolid takes the ID of the last matching row and stays "" if none is found.
         query = "SELECT * FROM tools WHERE Tool= @p0"
         Dim reader1 As SQLiteDataReader
-        reader1 = CreateParameterCommand(query, conn, DeviceName).ExecuteReader
+        reader1 = CreateParameterCommand(query, conn, reply).ExecuteReader
         Dim toolid = ""
         While reader1.Read()
             toolid = reader1("ID")
         End While
 
-        DeviceName = ""
+        reply = ""
         Dim i As Integer = 1
 
         Dim SelectedLogIndex As Integer = 0
@@ -174,19 +174,19 @@ Partial Public Class MED_Datalogger
         If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
 
             Dim tries As Integer = 0
-            Do Until DeviceName <> ""
+            Do Until reply <> ""
                 mySerialPort.WriteLine("Log")
                 ' The 2 s timeout replaces the 10 s used for connecting and stays in force for the
                 ' rest of the transfer.
                 mySerialPort.ReadTimeout = 2000
-                DeviceName = mySerialPort.ReadLine()
+                reply = mySerialPort.ReadLine()
 
 
                 Thread.Sleep(1)
                 tries = tries + 1
                 ' After two empty replies to "Log", the transfer ends before any log is read.
                 ' "Exit" takes the tool out of transfer mode.
-                If tries = 2 And DeviceName = "" Then
+                If tries = 2 And reply = "" Then
                     mySerialPort.WriteLine("Exit")
                     Select Case My.Settings.Sprache
                         Case 0
@@ -212,10 +212,10 @@ Partial Public Class MED_Datalogger
                     Exit Sub
                 End If
             Loop
-            Console.WriteLine(DeviceName)
+            Console.WriteLine(reply)
             i = 0
             Dim charSeparators() As Char = {","c}
-            Dim strings() = DeviceName.Split(charSeparators)
+            Dim strings() = reply.Split(charSeparators)
             Dim s As String
             For Each s In strings
                 LogFiles(i) = s
@@ -237,7 +237,7 @@ Partial Public Class MED_Datalogger
         ' The last split entry is never processed. For example, "A.LOG,B.LOG," splits into 3
         ' entries, so i = 3 and only indices 0 and 1 are read.
         While SelectedLogIndex < i - 1 And stopclick = False
-            Dim LogDate As String = ""
+            Dim recordCount As String = ""
             If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
 
                 ' The 20 ms gap separates the command from the log name. The reply bounds the
@@ -246,8 +246,8 @@ Partial Public Class MED_Datalogger
                 Thread.Sleep(20)
                 mySerialPort.WriteLine(LogFiles(SelectedLogIndex))
                 SelectedLog = LogFiles(SelectedLogIndex)
-                LogDate = mySerialPort.ReadLine()
-                vorhandeneSatze = LogDate
+                recordCount = mySerialPort.ReadLine()
+                vorhandeneSatze = recordCount
             Else
                 If SeriennummerSendenToolStripMenuItem.Checked Then
                     ' With the menu item checked, every command is prefixed with the serial
@@ -257,15 +257,15 @@ Partial Public Class MED_Datalogger
                     mySerialPort.WriteLine("GNJ")
 
                 End If
-                DeviceName = ""
-                Do Until DeviceName <> ""
-                    DeviceName = mySerialPort.ReadLine()
+                reply = ""
+                Do Until reply <> ""
+                    reply = mySerialPort.ReadLine()
                 Loop
-                DeviceName = DeviceName.Replace(serialNumber, "")
-                LogDate = DeviceName
-                vorhandeneSatze = LogDate
+                reply = reply.Replace(serialNumber, "")
+                recordCount = reply
+                vorhandeneSatze = recordCount
                 SelectedLog = "STANDARD.LOG"
-                Console.WriteLine(LogDate)
+                Console.WriteLine(recordCount)
             End If
 
             query = "SELECT * FROM logs WHERE Name = @p0 AND TID = @p1"
@@ -339,15 +339,15 @@ Partial Public Class MED_Datalogger
 
 
             End Using
-            ' HID is the log's ID. It is written as LID on every record and on the Bemerkung
+            ' logId is the log's ID. It is written as LID on every record and on the Bemerkung
             ' update.
             query = "SELECT * FROM logs WHERE Name = @p0 AND TID = @p1"
             Dim reader5 As SQLiteDataReader
             reader5 = CreateParameterCommand(query, conn, LogFiles(SelectedLogIndex), toolid).ExecuteReader
-            Dim HID As String
-            HID = ""
+            Dim logId As String
+            logId = ""
             While reader5.Read()
-                HID = reader5("ID")
+                logId = reader5("ID")
             End While
             reader5.Close()
             Try
@@ -356,28 +356,28 @@ Partial Public Class MED_Datalogger
             Catch ex As Exception
                 currentID = 1
             End Try
-            DeviceName = " "
+            reply = " "
             If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
                 ' Each step waits for "Ok" before the next is sent. The line after the final "Ok"
                 ' is stored as the log's Bemerkung.
                 mySerialPort.WriteLine("giveSet")
 
 
-                Do Until DeviceName = "Ok"
-                    DeviceName = mySerialPort.ReadLine()
+                Do Until reply = "Ok"
+                    reply = mySerialPort.ReadLine()
                 Loop
-                DeviceName = " "
+                reply = " "
 
                 mySerialPort.WriteLine(LogFiles(SelectedLogIndex))
 
-                Do Until DeviceName = "Ok"
-                    DeviceName = mySerialPort.ReadLine()
+                Do Until reply = "Ok"
+                    reply = mySerialPort.ReadLine()
                 Loop
-                DeviceName = ""
-                DeviceName = mySerialPort.ReadLine()
+                reply = ""
+                reply = mySerialPort.ReadLine()
                 Console.WriteLine("Test")
                 Dim query3 = "UPDATE  logs SET Bemerkung = @p0 WHERE ID = @p1"
-                Dim cmd4 = CreateParameterCommand(query3, conn, DeviceName, HID)
+                Dim cmd4 = CreateParameterCommand(query3, conn, reply, logId)
                 cmd4.ExecuteNonQuery()
                 Console.WriteLine("Test1")
             End If
@@ -385,18 +385,18 @@ Partial Public Class MED_Datalogger
 
             While currentID <= vorhandeneSatze And stopclick = False
 
-                Dim LogName As String = currentID
+                Dim recordNumber As String = currentID
                 Dim remainingTime = vorhandeneSatze - currentID
                 ' The estimate is 0.3 s per remaining record. For 250 remaining records this gives
                 ' 75 s, shown below as "15 s (1min.)".
                 remainingTime = CInt(remainingTime * 0.3)
                 Select Case My.Settings.Sprache
                     Case 0
-                        Me.Invoke(Sub() Label1.Text = "(Used Method ''" + SelectedLog + "'') " + LogName + " von " + LogDate)
+                        Me.Invoke(Sub() Label1.Text = "(Used Method ''" + SelectedLog + "'') " + recordNumber + " von " + recordCount)
                     Case 1
-                        Me.Invoke(Sub() Label1.Text = "(Used Method ''" + SelectedLog + "'') " + LogName + " of " + LogDate)
+                        Me.Invoke(Sub() Label1.Text = "(Used Method ''" + SelectedLog + "'') " + recordNumber + " of " + recordCount)
                     Case 2
-                        Me.Invoke(Sub() Label1.Text = "(Méthode utilisée''" + SelectedLog + "'') " + LogName + " de " + LogDate)
+                        Me.Invoke(Sub() Label1.Text = "(Méthode utilisée''" + SelectedLog + "'') " + recordNumber + " de " + recordCount)
                 End Select
                 Me.Invoke(Sub() Label1.Visible = True)
                 Me.Invoke(Sub() Label1.Update())
@@ -439,7 +439,7 @@ Partial Public Class MED_Datalogger
 
                 Me.Invoke(Sub() Label4.Visible = True)
                 Me.Invoke(Sub() Label4.Update())
-                DeviceName = " "
+                reply = " "
 
                 If toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "" Then
 
@@ -448,25 +448,25 @@ Partial Public Class MED_Datalogger
                     mySerialPort.WriteLine("giveSatz")
 
 
-                    Do Until DeviceName = "Ok"
-                        DeviceName = mySerialPort.ReadLine()
+                    Do Until reply = "Ok"
+                        reply = mySerialPort.ReadLine()
                     Loop
-                    DeviceName = " "
+                    reply = " "
 
                     mySerialPort.WriteLine(LogFiles(SelectedLogIndex))
-                    Do Until DeviceName = "Ok"
-                        DeviceName = mySerialPort.ReadLine()
+                    Do Until reply = "Ok"
+                        reply = mySerialPort.ReadLine()
                     Loop
-                    DeviceName = " "
+                    reply = " "
 
                     mySerialPort.WriteLine(currentID.ToString())
 
-                    Do Until DeviceName = "Ok"
-                        DeviceName = mySerialPort.ReadLine()
+                    Do Until reply = "Ok"
+                        reply = mySerialPort.ReadLine()
                     Loop
 
-                    DeviceName = mySerialPort.ReadLine()
-                    Console.WriteLine(DeviceName)
+                    reply = mySerialPort.ReadLine()
+                    Console.WriteLine(reply)
 
                 Else
 
@@ -482,12 +482,12 @@ Partial Public Class MED_Datalogger
                         mySerialPort.WriteLine("GJD," + currentFormatted.ToString("D3"))
 
                     End If
-                    DeviceName = ""
+                    reply = ""
 
-                    Do Until DeviceName <> ""
-                        DeviceName = mySerialPort.ReadLine()
+                    Do Until reply <> ""
+                        reply = mySerialPort.ReadLine()
                     Loop
-                    DeviceName = DeviceName.Replace(serialNumber, "")
+                    reply = reply.Replace(serialNumber, "")
 
                 End If
 
@@ -497,7 +497,7 @@ Partial Public Class MED_Datalogger
 
                 Dim i0 As Integer = 0
 
-                Dim words As String = DeviceName
+                Dim words As String = reply
                 Dim sperator() As Char = {"/"c, ","c}
                 Dim split() = words.Split(sperator)
                 Dim word As String
@@ -541,7 +541,7 @@ Partial Public Class MED_Datalogger
                         ' Columns follow field indices only up to 14. Field 23, the scaled
                         ' tolerance, fills '+/- Toleranz (%)', and fields 15 to 21 shift one
                         ' column to the right. Field 22 is not stored in this table.
-                        Dim cmd1 = CreateParameterCommand(query, conn, fixedText(0), fixedText(1), fixedText(2), fixedText(3), fixedText(4), fixedText(5), fixedText(6), fixedText(7), fixedText(8), fixedText(9), fixedText(10), fixedText(11), fixedText(12), fixedText(13), fixedText(14), fixedText(23), fixedText(15), fixedText(16), fixedText(17), fixedText(18), fixedText(19), fixedText(20), fixedText(21), HID)
+                        Dim cmd1 = CreateParameterCommand(query, conn, fixedText(0), fixedText(1), fixedText(2), fixedText(3), fixedText(4), fixedText(5), fixedText(6), fixedText(7), fixedText(8), fixedText(9), fixedText(10), fixedText(11), fixedText(12), fixedText(13), fixedText(14), fixedText(23), fixedText(15), fixedText(16), fixedText(17), fixedText(18), fixedText(19), fixedText(20), fixedText(21), logId)
 
                         cmd1.ExecuteNonQuery()
                     End If
@@ -550,7 +550,7 @@ Partial Public Class MED_Datalogger
                         ' The mapping matches satz up to field 21. Field 22 then fills
                         ' 'ICtemperatur' and fields 24 and 25 hold the GPS values, giving 27
                         ' values for @p0 to @p26.
-                        Dim cmd1 = CreateParameterCommand(query, conn, fixedText(0), fixedText(1), fixedText(2), fixedText(3), fixedText(4), fixedText(5), fixedText(6), fixedText(7), fixedText(8), fixedText(9), fixedText(10), fixedText(11), fixedText(12), fixedText(13), fixedText(14), fixedText(23), fixedText(15), fixedText(16), fixedText(17), fixedText(18), fixedText(19), fixedText(20), fixedText(21), fixedText(22), fixedText(24), fixedText(25), HID)
+                        Dim cmd1 = CreateParameterCommand(query, conn, fixedText(0), fixedText(1), fixedText(2), fixedText(3), fixedText(4), fixedText(5), fixedText(6), fixedText(7), fixedText(8), fixedText(9), fixedText(10), fixedText(11), fixedText(12), fixedText(13), fixedText(14), fixedText(23), fixedText(15), fixedText(16), fixedText(17), fixedText(18), fixedText(19), fixedText(20), fixedText(21), fixedText(22), fixedText(24), fixedText(25), logId)
                         cmd1.ExecuteNonQuery()
                     End If
 
@@ -560,42 +560,42 @@ Partial Public Class MED_Datalogger
                         ' 6 and 11 the torques, 8 the unit and 26 'Schieber'. Fields 7, 16, 17 and
                         ' 23 are dropped. The scaling above still applies, so field 19 arrives
                         ' divided by 10.
-                        Dim cmd1 = CreateParameterCommand(query, conn, fixedText(0), fixedText(1), fixedText(2), fixedText(3), fixedText(4), fixedText(5), fixedText(9), fixedText(10), fixedText(6), fixedText(11), fixedText(8), fixedText(12), fixedText(13), fixedText(14), fixedText(15), fixedText(26), fixedText(18), fixedText(19), fixedText(20), fixedText(21), fixedText(22), fixedText(24), fixedText(25), HID)
+                        Dim cmd1 = CreateParameterCommand(query, conn, fixedText(0), fixedText(1), fixedText(2), fixedText(3), fixedText(4), fixedText(5), fixedText(9), fixedText(10), fixedText(6), fixedText(11), fixedText(8), fixedText(12), fixedText(13), fixedText(14), fixedText(15), fixedText(26), fixedText(18), fixedText(19), fixedText(20), fixedText(21), fixedText(22), fixedText(24), fixedText(25), logId)
                         cmd1.ExecuteNonQuery()
                     End If
                     If SelectedBox(0) = "H" Then
                         query = "INSERT Into satzhem ('Lfd.Nr.','Vorgangsnr.','Datum','Uhrzeit','Typ','Seriennummer','Ergebnis','Drehmoment Soll','Drehmoment Ist','Einheit','Hübe','LID') VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11)"
-                        Dim cmd1 = CreateParameterCommand(query, conn, fixedText(0), fixedText(1), fixedText(2), fixedText(3), fixedText(4), fixedText(5), fixedText(6), fixedText(7), fixedText(8), fixedText(9), fixedText(10), HID)
+                        Dim cmd1 = CreateParameterCommand(query, conn, fixedText(0), fixedText(1), fixedText(2), fixedText(3), fixedText(4), fixedText(5), fixedText(6), fixedText(7), fixedText(8), fixedText(9), fixedText(10), logId)
                         cmd1.ExecuteNonQuery()
                     End If
 
 
                     If Not (toolFamily = "A" Or toolFamily = "B" Or toolFamily = "H" Or toolFamily = "V" Or toolFamily = "M" Or toolFamily = "S" Or toolFamily = "") Then
-                        Dim quer As String()
-                        ReDim quer(15)
-                        quer(0) = currentID
+                        Dim record As String()
+                        ReDim record(15)
+                        record(0) = currentID
                         ' Field 10 is seconds since 1970-01-01.
-                        quer(1) = (New DateTime(1970, 1, 1)).AddSeconds(CInt(fixedText(10))).ToLocalTime().ToShortDateString()
-                        quer(2) = (New DateTime(1970, 1, 1)).AddSeconds(CInt(fixedText(10))).ToLocalTime().ToLongTimeString()
-                        quer(3) = (CDbl(fixedText(2)) / 1000).ToString("0.000")
-                        quer(4) = (CDbl(fixedText(1)) / 1000).ToString("0.000")
+                        record(1) = (New DateTime(1970, 1, 1)).AddSeconds(CInt(fixedText(10))).ToLocalTime().ToShortDateString()
+                        record(2) = (New DateTime(1970, 1, 1)).AddSeconds(CInt(fixedText(10))).ToLocalTime().ToLongTimeString()
+                        record(3) = (CDbl(fixedText(2)) / 1000).ToString("0.000")
+                        record(4) = (CDbl(fixedText(1)) / 1000).ToString("0.000")
                         ' Tolerances are sent as offsets from the nominal value. For example,
                         ' 25000 + 1500 is stored as "26.500".
-                        quer(5) = ((CDbl(fixedText(2)) + CDbl(fixedText(3))) / 1000).ToString("0.000")
-                        quer(6) = ((CDbl(fixedText(2)) + CDbl(fixedText(4))) / 1000).ToString("0.000")
+                        record(5) = ((CDbl(fixedText(2)) + CDbl(fixedText(3))) / 1000).ToString("0.000")
+                        record(6) = ((CDbl(fixedText(2)) + CDbl(fixedText(4))) / 1000).ToString("0.000")
                         ' Field 5 is the nominal angle, which the angle tolerances are added to,
                         ' and field 6 the actual angle.
-                        quer(7) = (CDbl(fixedText(6)) / 10).ToString("0.0")
-                        quer(8) = (CDbl(fixedText(5)) / 10).ToString("0.0")
-                        quer(9) = ((CDbl(fixedText(5)) + CDbl(fixedText(7))) / 10).ToString("0.0")
-                        quer(10) = ((CDbl(fixedText(5)) + CDbl(fixedText(8))) / 10).ToString("0.0")
-                        quer(11) = fixedText(11)
-                        quer(12) = fixedText(14)
-                        quer(13) = fixedText(12)
-                        quer(14) = fixedText(13)
-                        quer(15) = HID
+                        record(7) = (CDbl(fixedText(6)) / 10).ToString("0.0")
+                        record(8) = (CDbl(fixedText(5)) / 10).ToString("0.0")
+                        record(9) = ((CDbl(fixedText(5)) + CDbl(fixedText(7))) / 10).ToString("0.0")
+                        record(10) = ((CDbl(fixedText(5)) + CDbl(fixedText(8))) / 10).ToString("0.0")
+                        record(11) = fixedText(11)
+                        record(12) = fixedText(14)
+                        record(13) = fixedText(12)
+                        record(14) = fixedText(13)
+                        record(15) = logId
                         query = "INSERT Into satzstahlwille ('Lfd.Nr.','Datum','Uhrzeit','Drehmoment Soll','Drehmoment Ist','+ Toleranz Drehmoment','- Toleranz Drehmoment','Drehwinkel Ist (°)','Drehwinkel Soll (°)','+ Toleranz Drehwinkel (°)','- Toleranz Drehwinkel (°)','Ergebnis','Einheit','Modus','Methode','LID') VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11, @p12, @p13, @p14, @p15)"
-                        Dim cmd1 = CreateParameterCommand(query, conn, quer)
+                        Dim cmd1 = CreateParameterCommand(query, conn, record)
                         cmd1.ExecuteNonQuery()
                     End If
 
