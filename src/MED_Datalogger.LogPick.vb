@@ -25,29 +25,28 @@ Partial Public Class MED_Datalogger
 
             selectedtool = ComboBox1.Text
             selectedlog = ComboBox2.Text
-            Dim database As New SQLiteConnection("medlog.sqlite")
-            Dim database2 As New SQLiteConnection("Data Source=medlog.sqlite;Version=3")
-            database2.Open()
+            Dim database As New SQLiteConnection("Data Source=medlog.sqlite;Version=3")
+            database.Open()
             Dim sql As String
             ' The tool is matched on its exact name. Its ID is the TID that the logs table uses to
             ' link logs to tools.
             sql = "SELECT * FROM tools WHERE Tool= @tool"
-            Dim command As New SQLiteCommand(sql, database2)
+            Dim command As New SQLiteCommand(sql, database)
             command.Parameters.AddWithValue("@tool", selectedtool)
             Dim result As SQLiteDataReader = command.ExecuteReader()
-            Dim val As String = Nothing
+            Dim toolId As String = Nothing
             ' If several tools share the name, the ID of the last row read wins. If none match,
-            ' val stays Nothing and the log lookups below find no rows for that tool.
+            ' toolId stays Nothing and the log lookups below find no rows for that tool.
             While result.Read()
-                val = result("ID")
+                toolId = result("ID")
             End While
             result.Close()
             ' Logs are identified by name together with the owning tool's ID, so two tools may
             ' have logs with the same name.
             sql = "SELECT * FROM logs WHERE Name = @name AND TID = @tid"
-            command = New SQLiteCommand(sql, database2)
+            command = New SQLiteCommand(sql, database)
             command.Parameters.AddWithValue("@name", selectedlog)
-            command.Parameters.AddWithValue("@tid", val)
+            command.Parameters.AddWithValue("@tid", toolId)
             result = command.ExecuteReader()
             ' The box is cleared again right before appending, so only remarks of this lookup end
             ' up in it. If several logs match, their remarks are joined with no separator.
@@ -66,63 +65,61 @@ Partial Public Class MED_Datalogger
             result.Close()
 
             ' The same lookup runs again to get the log's ID. As with the tool, the last matching
-            ' row wins, and valx stays Nothing when no log matches.
+            ' row wins, and logId stays Nothing when no log matches.
             sql = "SELECT * FROM logs WHERE Name= @name AND TID = @tid"
-            command = New SQLiteCommand(sql, database2)
+            command = New SQLiteCommand(sql, database)
             command.Parameters.AddWithValue("@name", selectedlog)
-            command.Parameters.AddWithValue("@tid", val)
+            command.Parameters.AddWithValue("@tid", toolId)
             result = command.ExecuteReader()
-            Dim valx As String = Nothing
+            Dim logId As String = Nothing
             While result.Read
-                valx = result("ID")
+                logId = result("ID")
             End While
             result.Close()
-            Dim rowstrg As Integer
+            Dim columnSet As Integer
             ' Text(0) needs a non-empty tool name. With an empty ComboBox1 it throws here, outside
             ' any Try, before the connection is closed. The letter test is case-sensitive, so a
             ' lowercase first letter falls through to the last branch.
             If ComboBox1.Text(0) = "M" Or ComboBox1.Text(0) = "V" Then
-                rowstrg = 1
+                columnSet = 1
                 ' Tools starting with "M" or "V" read from satz. Column names containing spaces,
                 ' dots, slashes or parentheses must stay in square brackets for SQLite to accept
-                ' them. rowstrg 1 selects the header block that renames exactly these columns.
+                ' them. columnSet 1 selects the header block that renames exactly these columns.
                 sql = "SELECT [Lfd.Nr.], [Vorgangsnr.], Datum, Uhrzeit, Ergebnis, Drehrichtung, [Drehmoment Soll], [Drehmoment Ist], Einheit,  [Drehwinkel Soll (°)], [Drehwinkel Ist (°)], Enddrehmoment, [U. Grenzwert], [O. Grenzwert], Grenzwerteinheit, [+/- Toleranz (%)],Benutzer, Programm, [Ges. Drehwinkel (°)], [Schraubzeit (s)], [Spannung (in Volt)], [Frequenz (in Hz)], [Motortemperatur (in °C)] from satz WHERE LID = @lid"
             End If
             ' Tools starting with "B" or "A" read from satzmad. It has battery, IC temperature and
-            ' GPS columns and no frequency column. rowstrg 2 selects the matching header block.
+            ' GPS columns and no frequency column. columnSet 2 selects the matching header block.
             If ComboBox1.Text(0) = "B" Or ComboBox1.Text(0) = "A" Then
-                rowstrg = 2
+                columnSet = 2
                 sql = "SELECT [Lfd.Nr.], [Vorgangsnr.], Datum, Uhrzeit, Ergebnis, Drehrichtung, [Drehmoment Soll], [Drehmoment Ist], Einheit,  [Drehwinkel Soll (°)], [Drehwinkel Ist (°)], Enddrehmoment, [U. Grenzwert], [O. Grenzwert], Grenzwerteinheit, [+/- Toleranz (%)],Benutzer, Programm, [Ges. Drehwinkel (°)], [Schraubzeit (s)], [Spannung (in Volt)], [Akkutemperatur (in °C)], [Motortemperatur (in °C)], [ICtemperatur (in °C)],[Breite (GPS)],[Länge (GPS)] from satzmad WHERE LID = @lid"
             End If
 
             ' Tools starting with "S" read from satzmsd. It has thread counts, mean and break
-            ' torque, and no angle columns. rowstrg 3 selects the matching header block.
+            ' torque, and no angle columns. columnSet 3 selects the matching header block.
             If ComboBox1.Text(0) = "S" Then
-                rowstrg = 3
+                columnSet = 3
                 sql = "SELECT [Lfd.Nr.], [Vorgangsnr.], Datum, Uhrzeit, Ergebnis, Drehrichtung, [Gangzahl Soll], [Gangzahl Ist],[Durchschnittsdrehmoment],[Losbrechmoment], Einheit, [U. Grenzwert], [O. Grenzwert], Grenzwerteinheit,Benutzer,Schieber, [Schraubzeit (s)], [Spannung (in Volt)], [Akkutemperatur (in °C)], [Motortemperatur (in °C)], [ICtemperatur (in °C)],[Breite (GPS)],[Länge (GPS)] from satzmsd WHERE LID = @lid"
             End If
 
             ' Tools starting with "H" read from satzhem. It has type, serial number and stroke
-            ' count columns. rowstrg 4 selects the matching header block.
+            ' count columns. columnSet 4 selects the matching header block.
             If ComboBox1.Text(0) = "H" Then
-                rowstrg = 4
+                columnSet = 4
                 sql = "SELECT [Lfd.Nr.], [Vorgangsnr.], Datum, Uhrzeit,Typ, Seriennummer ,Ergebnis, [Drehmoment Soll], [Drehmoment Ist], Einheit, Hübe from satzhem WHERE LID = @lid"
             End If
 
 
-            ' Any other first letter reads from satzstahlwille with rowstrg 0. For example, a tool
+            ' Any other first letter reads from satzstahlwille with columnSet 0. For example, a tool
             ' named "X1" lands here, while "M1" takes the satz query above.
             If ComboBox1.Text(0) <> "A" And ComboBox1.Text(0) <> "B" And ComboBox1.Text(0) <> "H" And ComboBox1.Text(0) <> "V" And ComboBox1.Text(0) <> "M" And ComboBox1.Text(0) <> "S" And ComboBox1.Text(0) <> "" Then
-                rowstrg = 0
+                columnSet = 0
                 sql = "SELECT [Lfd.Nr.], [Datum], [Uhrzeit],[Ergebnis], [Drehmoment Soll], [Drehmoment Ist] ,[+ Toleranz Drehmoment],[- Toleranz Drehmoment],[Einheit], [Drehwinkel Soll (°)], [Drehwinkel Ist (°)],[+ Toleranz Drehwinkel (°)],[- Toleranz Drehwinkel (°)], [Modus], [Methode] from satzstahlwille WHERE LID = @lid"
             End If
 
-            Dim command3 As SQLiteCommand
-            command3 = New SQLiteCommand(sql, database2)
-            Dim da As New SQLiteDataAdapter(sql, database2)
+            Dim da As New SQLiteDataAdapter(sql, database)
             ' The log ID found above is the LID that links measurement records to their log. When
             ' no log matched, the fill returns no rows.
-            da.SelectCommand.Parameters.AddWithValue("@lid", valx)
+            da.SelectCommand.Parameters.AddWithValue("@lid", logId)
             Dim dt As New DataTable()
             Try
                 ' The grid is made visible before the fill, so it stays visible even when the fill
@@ -132,11 +129,11 @@ Partial Public Class MED_Datalogger
                 ' The column names in dt are the ones from the SELECT list, brackets removed. The
                 ' renames below look them up by exactly those names.
                 da.Fill(dt)
-                ' rowstrg must agree with the query chosen above. Every name looked up in a block
+                ' columnSet must agree with the query chosen above. Every name looked up in a block
                 ' has to be a column of that query. Otherwise dt.Columns returns Nothing, setting
                 ' ColumnName throws, and the Catch skips binding, leaving the grid on its previous
                 ' table.
-                Select Case (rowstrg)
+                Select Case (columnSet)
 
                     Case 0
 
@@ -507,7 +504,7 @@ Partial Public Class MED_Datalogger
 
             ' The connection is closed here only when no exception escaped the code above. The
             ' fill and rename failures are caught and do not prevent this.
-            database2.Close()
+            database.Close()
         End If
     End Sub
 

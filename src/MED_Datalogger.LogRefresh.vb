@@ -11,37 +11,34 @@ Partial Public Class MED_Datalogger
     ''' </summary>
     Private Sub RefreshLog(Logname As String, Toolname As String)
 
-        Dim x As Integer
-        Dim tool As String = Toolname
-        ' The family choice below reads ComboBox1.Text, not the tool variable, so this assignment
-        ' has to come first.
-        ComboBox1.Text = tool
-        Dim LOgn As String = Logname
-        ComboBox2.Text = LOgn
+        Dim columnSet As Integer
+        ' The family choice below reads ComboBox1.Text, not Toolname, so this assignment has to
+        ' come first.
+        ComboBox1.Text = Toolname
+        ComboBox2.Text = Logname
 
-        Dim db2 As New SQLiteConnection("medlog.sqlite")
         ' The relative Data Source resolves against the process working directory, not the
         ' executable folder.
-        db2 = New SQLiteConnection("Data Source=medlog.sqlite;Version=3")
+        Dim db2 As New SQLiteConnection("Data Source=medlog.sqlite;Version=3")
         db2.Open()
         Dim query As String
         query = "SELECT * FROM tools WHERE Tool= @tool"
         Dim comm2 As New SQLiteCommand(query, db2)
-        comm2.Parameters.AddWithValue("@tool", tool)
+        comm2.Parameters.AddWithValue("@tool", Toolname)
         Dim readert As SQLiteDataReader = comm2.ExecuteReader
-        ' If several tools share the name, the last row read supplies IDT. If none matches, IDT
-        ' stays Nothing.
-        Dim IDT As String = Nothing
+        ' If several tools share the name, the last row read supplies toolId. If none matches,
+        ' toolId stays Nothing.
+        Dim toolId As String = Nothing
         While readert.Read
-            IDT = readert("ID")
+            toolId = readert("ID")
         End While
         readert.Close()
         ' Remarks are matched on both log name and tool ID, so same-named logs of other tools add
         ' nothing here.
         query = "SELECT * FROM logs WHERE Name = @name AND TID = @tid"
         Dim comm3 As New SQLiteCommand(query, db2)
-        comm3.Parameters.AddWithValue("@name", LOgn)
-        comm3.Parameters.AddWithValue("@tid", IDT)
+        comm3.Parameters.AddWithValue("@name", Logname)
+        comm3.Parameters.AddWithValue("@tid", toolId)
         Dim readerkl As SQLiteDataReader = comm3.ExecuteReader
         ' Cleared first so remarks from the previously shown log never remain. Several matching
         ' rows are appended back to back with no separator.
@@ -62,20 +59,20 @@ Partial Public Class MED_Datalogger
         ' never shown.
         query = "SELECT * FROM logs WHERE Name= @name AND TID = @tid"
         Dim comm4 As New SQLiteCommand(query, db2)
-        comm4.Parameters.AddWithValue("@name", LOgn)
-        comm4.Parameters.AddWithValue("@tid", IDT)
+        comm4.Parameters.AddWithValue("@name", Logname)
+        comm4.Parameters.AddWithValue("@tid", toolId)
         Dim readerl As SQLiteDataReader = comm4.ExecuteReader
         Dim LogId As String = Nothing
         While readerl.Read
             LogId = readerl("ID")
         End While
         readerl.Close()
-        ' The first character of the tool name picks the record table and the heading set in x.
-        ' The tests are separate Ifs, not ElseIf, but each letter satisfies at most one, so their
-        ' order does not matter. For example, "S12" starts with "S", so x = 3 and rows come from
-        ' satzmsd.
+        ' The first character of the tool name picks the record table and the heading set in
+        ' columnSet. The tests are separate Ifs, not ElseIf, but each letter satisfies at most one,
+        ' so their order does not matter. For example, "S12" starts with "S", so columnSet = 3 and
+        ' rows come from satzmsd.
         If ComboBox1.Text(0) = "M" Or ComboBox1.Text(0) = "V" Then
-            x = 1
+            columnSet = 1
             ' Names with spaces, dots, parentheses or ° must stay in square brackets, which SQLite
             ' accepts as identifier quotes. Every column selected here must match a rename in Case
             ' 1 below.
@@ -85,7 +82,7 @@ Partial Public Class MED_Datalogger
                           " [Spannung (in Volt)], [Frequenz (in Hz)], [Motortemperatur (in °C)] from satz WHERE LID = @lid"
         End If
         If ComboBox1.Text(0) = "B" Or ComboBox1.Text(0) = "A" Then
-            x = 2
+            columnSet = 2
 
 
             ' Same columns as the M/V query, minus Frequenz, plus battery and IC temperature and
@@ -97,7 +94,7 @@ Partial Public Class MED_Datalogger
                           "[Breite (GPS)],[Länge (GPS)] from satzmad WHERE LID = @lid"
         End If
         If ComboBox1.Text(0) = "S" Then
-            x = 3
+            columnSet = 3
             ' This family has thread counts, mean and breakaway torque and Schieber instead of the
             ' torque and angle targets. Each column must match a rename in Case 3 below.
             query = "SELECT [Lfd.Nr.], [Vorgangsnr.], Datum, Uhrzeit, Ergebnis, Drehrichtung, [Gangzahl Soll], [Gangzahl Ist]," &
@@ -107,7 +104,7 @@ Partial Public Class MED_Datalogger
                           "[Breite (GPS)],[Länge (GPS)] from satzmsd WHERE LID = @lid"
         End If
         If ComboBox1.Text(0) = "H" Then
-            x = 4
+            columnSet = 4
 
 
             ' The shortest column set. Typ, Seriennummer and Hübe exist only here and are renamed
@@ -119,12 +116,11 @@ Partial Public Class MED_Datalogger
         ' Catch-all for any other first letter. It reads satzstahlwille, which has no Vorgangsnr.
         ' column, so Case 0 below must not rename one.
         If Not (ComboBox1.Text(0) = "A" Or ComboBox1.Text(0) = "B" Or ComboBox1.Text(0) = "H" Or ComboBox1.Text(0) = "V" Or ComboBox1.Text(0) = "M" Or ComboBox1.Text(0) = "S" Or ComboBox1.Text(0) = "") Then
-            x = 0
+            columnSet = 0
             query = "SELECT [Lfd.Nr.], [Datum], [Uhrzeit],[Ergebnis], [Drehmoment Soll], [Drehmoment Ist] ," &
                       "[+ Toleranz Drehmoment],[- Toleranz Drehmoment],[Einheit], [Drehwinkel Soll (°)], [Drehwinkel Ist (°)]," &
                       "[+ Toleranz Drehwinkel (°)],[- Toleranz Drehwinkel (°)], [Modus], [Methode] from satzstahlwille WHERE LID = @lid"
         End If
-        Dim command As New SQLiteCommand(query, db2)
 
         ' The adapter builds its own select command from query. The @lid parameter is bound on
         ' that command, and the grid rows depend only on it.
@@ -143,7 +139,7 @@ Partial Public Class MED_Datalogger
             ' the query makes Columns(...) return Nothing and throws. That skips every later
             ' rename and the binding. When a column is added or removed in a query, change the
             ' matching Case for all three languages.
-            Select Case x
+            Select Case columnSet
                 Case 0
                     ' Column names in a DataTable must be unique, ignoring case. A new heading
                     ' must not equal a current name of another column in the same table, or the
@@ -489,8 +485,8 @@ Partial Public Class MED_Datalogger
             End Select
 
 
-            ' Reached only after every rename for the current x has succeeded, so the grid builds
-            ' its columns from the final headings.
+            ' Reached only after every rename for the current columnSet has succeeded, so the grid
+            ' builds its columns from the final headings.
             TransparentDataGridView1.DataSource = dbdataset
 
         Catch ex As Exception
