@@ -107,7 +107,7 @@ Partial Public Class MED_Datalogger
                         reply = mySerialPort.ReadLine()
                     End While
                     ' The reply to "RTC" is only written to the console.
-                    Console.WriteLine((reply))
+                    Console.WriteLine(reply)
 
                 End If
 
@@ -253,7 +253,6 @@ Partial Public Class MED_Datalogger
                     Label1.Update()
 
                     'Database
-                    Dim SQLconnection As New SQLiteConnection("medlog.sqlite")
                     Dim dbConnection As New SQLiteConnection("Data Source=medlog.sqlite;Version=3")
                     dbConnection.Open()
 

@@ -102,7 +102,6 @@ Partial Public Class MED_Datalogger
 
 
         Dim conn As SQLiteConnection
-        Dim myConnection = New SQLiteConnection("medlog.sqlite")
         ' The relative file name is resolved against the current working directory.
         conn = New SQLiteConnection("Data Source=medlog.sqlite;Version=3")
 

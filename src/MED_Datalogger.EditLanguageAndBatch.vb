@@ -9,10 +9,6 @@ Partial Public Class MED_Datalogger
         ' the other two edit handlers.
         If (BackgroundWorker1.IsBusy) Then Exit Sub
 
-
-        Dim con As SQLiteConnection
-        con = New SQLiteConnection("medlog.sqlite")
-
         Dim dbcon As SQLiteConnection
         dbcon = New SQLiteConnection("Data Source=medlog.sqlite;Version=3")
         dbcon.Open()
@@ -73,15 +69,13 @@ Partial Public Class MED_Datalogger
             Exit Sub
         End If
 
-        Dim text As String = myform.RichTextBox1.Text
-
         ' This matches on the tool name, so every row with that name gets the new text, not only
         ' the ID found above.
         Dim sqlquery1 As String = "UPDATE tools SET Bezeichnung = @bezeichnung WHERE Tool = @tool"
         Dim selcmd1 As New SQLiteCommand(sqlquery1, dbcon)
         selcmd1.Parameters.AddWithValue("@bezeichnung", myform.RichTextBox1.Text)
         selcmd1.Parameters.AddWithValue("@tool", ComboBox1.Text)
-        Dim myReader1 As Integer = selcmd1.ExecuteNonQuery()
+        selcmd1.ExecuteNonQuery()
         sqlquery = "SELECT * FROM tools WHERE Tool= @tool"
         Dim selcmd5 As New SQLiteCommand(sqlquery, dbcon)
         selcmd5.Parameters.AddWithValue("@tool", ComboBox1.Text)
@@ -115,8 +109,6 @@ Partial Public Class MED_Datalogger
 
     Private Sub DateibeschreibungEingebenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DateibeschreibungEingebenToolStripMenuItem.Click
         If (BackgroundWorker1.IsBusy) Then Exit Sub
-        Dim con As SQLiteConnection
-        con = New SQLiteConnection("medlog.sqlite")
 
         Dim dbcon As SQLiteConnection
         dbcon = New SQLiteConnection("Data Source=medlog.sqlite;Version=3")
@@ -176,7 +168,7 @@ Partial Public Class MED_Datalogger
         Dim selcmd2 As New SQLiteCommand(sqlquery, dbcon)
         selcmd2.Parameters.AddWithValue("@bemerkung", text)
         selcmd2.Parameters.AddWithValue("@id", LID)
-        Dim myReader2 As Integer = selcmd2.ExecuteNonQuery()
+        selcmd2.ExecuteNonQuery()
         sqlquery = "SELECT * FROM logs WHERE Name = @name AND TID = @tid"
         Dim selcmd3 As New SQLiteCommand(sqlquery, dbcon)
         selcmd3.Parameters.AddWithValue("@name", ComboBox2.Text)
@@ -219,11 +211,9 @@ Partial Public Class MED_Datalogger
                 msg1 = MsgBox(msgbox1, msgbox3, msgbox2)
         End Select
 
-        ' A value of 1 is MsgBoxResult.Ok. If Sprache is not 0, 1 or 2, no prompt is shown, msg1
-        ' keeps its default of 0 and nothing is deleted.
-        If msg1 = 1 Then
-            Dim con As SQLiteConnection
-            con = New SQLiteConnection("medlog.sqlite")
+        ' If Sprache is not 0, 1 or 2, no prompt is shown, msg1 keeps its default of 0 and nothing
+        ' is deleted.
+        If msg1 = MsgBoxResult.Ok Then
             Dim dbcon As SQLiteConnection
             dbcon = New SQLiteConnection("Data Source=medlog.sqlite;Version=3")
             dbcon.Open()
@@ -254,7 +244,7 @@ Partial Public Class MED_Datalogger
                 sqlquery = "DELETE from satz WHERE LID = @lid"
                 Dim selcmd4 As New SQLiteCommand(sqlquery, dbcon)
                 selcmd4.Parameters.AddWithValue("@lid", LID)
-                Dim myReader4 As Integer = selcmd4.ExecuteNonQuery()
+                selcmd4.ExecuteNonQuery()
             Catch ex As Exception
 
             End Try
@@ -262,7 +252,7 @@ Partial Public Class MED_Datalogger
                 sqlquery = "DELETE from satzmad WHERE LID = @lid"
                 Dim selcmd6 As New SQLiteCommand(sqlquery, dbcon)
                 selcmd6.Parameters.AddWithValue("@lid", LID)
-                Dim myReader6 As Integer = selcmd6.ExecuteNonQuery()
+                selcmd6.ExecuteNonQuery()
             Catch ex As Exception
 
             End Try
@@ -270,7 +260,7 @@ Partial Public Class MED_Datalogger
             sqlquery = "DELETE from logs WHERE ID = @id"
             Dim selcmd2 As New SQLiteCommand(sqlquery, dbcon)
             selcmd2.Parameters.AddWithValue("@id", LID)
-            Dim myReader2 As Integer = selcmd2.ExecuteNonQuery()
+            selcmd2.ExecuteNonQuery()
 
 
             ' The deleted log can no longer be selected, so the grid and the log list are emptied
@@ -403,7 +393,7 @@ Partial Public Class MED_Datalogger
                 msg = MsgBox("Le fichier seul sera supprimé de l'outil.", MsgBoxStyle.OkCancel)
         End Select
         ' Only OK connects and closes the logs; Cancel closes none.
-        If msg = 1 Then
+        If msg = MsgBoxResult.Ok Then
 
             Select Case My.Settings.Sprache
                 Case 0

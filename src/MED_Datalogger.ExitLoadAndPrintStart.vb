@@ -34,10 +34,10 @@ Partial Public Class MED_Datalogger
             ' The first character of the selection goes to toolFamily and the whole selection to
             ' serialNumber. An empty selection makes Text(0) throw, and toolFamily is then left
             ' empty.
-            toolFamily = CStr(ComboBox1.Text(0))
+            toolFamily = ComboBox1.Text(0)
             serialNumber = ComboBox1.Text
             ' A selection starting with "G" also leaves toolFamily empty.
-            If CStr(ComboBox1.Text(0)) = "G" Then
+            If ComboBox1.Text(0) = "G" Then
                 toolFamily = ""
             End If
         Catch ex As Exception

@@ -12,9 +12,9 @@ Partial Public Class MED_Datalogger
 
 
 
-             ' While BackgroundWorker1 is busy, a new selection is ignored, so the remarks box and
-             ' the grid keep showing the previously loaded log.
-             If BackgroundWorker1.IsBusy <> True Then
+        ' While BackgroundWorker1 is busy, a new selection is ignored, so the remarks box and
+        ' the grid keep showing the previously loaded log.
+        If BackgroundWorker1.IsBusy <> True Then
             ' The box is hidden while it is emptied and then shown again before any query runs, so
             ' it stays visible and empty if loading fails.
             RichTextBox2.Visible = False

@@ -6,9 +6,7 @@ Imports GemBox.Spreadsheet
 Partial Public Class MED_Datalogger
     Inherits System.Windows.Forms.Form
 
-    'Required by the Windows Form Designer
-
-Private Sub PdfToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PdfToolStripMenuItem.Click
+    Private Sub PdfToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PdfToolStripMenuItem.Click
         ' Only BackgroundWorker1 is checked before exporting.
         If BackgroundWorker1.IsBusy <> True Then
             Label1.Visible = False

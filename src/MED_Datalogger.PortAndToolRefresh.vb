@@ -38,9 +38,8 @@ Partial Public Class MED_Datalogger
         ComboBox2.Text = ""
         ComboBox2.Items.Clear()
         ComboBox1.Text = Name
-        Dim cnn As SQLiteConnection = New SQLiteConnection("medlog.sqlite")
         ' The relative file name resolves against the current working directory.
-        cnn = New SQLiteConnection("Data Source=medlog.sqlite;Version=3")
+        Dim cnn As SQLiteConnection = New SQLiteConnection("Data Source=medlog.sqlite;Version=3")
         cnn.Open()
         Dim sql As String = "SELECT * FROM tools WHERE Tool= @Tool"
         Dim command As SQLiteCommand

@@ -308,7 +308,7 @@ Partial Public Class MED_Datalogger
                             ' iRow Mod 2 is nonzero for odd indexes, so the second, fourth, … rows
                             ' are shaded light gray. The shading is drawn before the text and
                             ' border so they stay visible.
-                            If Integer.Parse(iRow) Mod 2 Then
+                            If iRow Mod 2 Then
                                 e.Graphics.FillRectangle(New SolidBrush(Drawing.Color.LightGray), _
                                     New Rectangle(arrColumnLefts(iCount), iTopMargin, _
                                     arrColumnWidths(iCount), iCellHeight))

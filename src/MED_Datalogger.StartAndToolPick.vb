@@ -164,8 +164,6 @@ Partial Public Class MED_Datalogger
 
         '   Setup the sqlite database
 
-        Dim connectionSQLite As New SQLite.SQLiteConnection("medlog.sqlite")
-
         ' The relative Data Source resolves against the current working directory, not the
         ' executable's folder. SQLite creates the file on Open if it is missing.
         Dim m_dbConnection As New SQLite.SQLiteConnection("Data Source=medlog.sqlite;Version=3")
@@ -388,19 +386,13 @@ Partial Public Class MED_Datalogger
             ' Clears the old tool's files first, so a tool with no logs shows an empty list.
             ComboBox2.Items.Clear()
 
-            Dim VarTool As String
-
-            VarTool = ComboBox1.Text
-
-            Dim connectionSQLite As New SQLite.SQLiteConnection("medlog.sqlite")
-
             Dim m_dbConnection As New SQLite.SQLiteConnection("Data Source=medlog.sqlite;Version=3")
             m_dbConnection.Open()
             Dim sql As String
             sql = "Select * FROM tools WHERE Tool= @tool"
 
             Dim command As New SQLite.SQLiteCommand(sql, m_dbConnection)
-            command.Parameters.AddWithValue("@tool", VarTool)
+            command.Parameters.AddWithValue("@tool", ComboBox1.Text)
             Dim reader As SQLite.SQLiteDataReader = command.ExecuteReader()
             Dim ri As String = Nothing
             ' Tool names are not unique in the schema, so when several rows match, the last ID

@@ -52,10 +52,9 @@ Partial Public Class MED_Datalogger
         ' Remember selection
         Me.itemClicked.CheckState = CheckState.Checked
 
-        Dim MenuItem As ToolStripMenuItem = CType(sender, ToolStripMenuItem)
         ' Com holds the item's position in the port drop-down and Port holds its name. IndexOf
         ' returns -1 if the item is not in that list. Save keeps both across runs.
-        My.Settings.Com = Me.PortWählenToolStripMenuItem.DropDownItems.IndexOf(MenuItem)
+        My.Settings.Com = Me.PortWählenToolStripMenuItem.DropDownItems.IndexOf(itemClicked)
         My.Settings.Port = itemClicked.Text
         My.Settings.Save()
 
