@@ -16,7 +16,7 @@ Partial Class MED_Datalogger
     Friend WithEvents PrintDialog1 As System.Windows.Forms.PrintDialog
     Friend WithEvents PrintDialog2 As System.Windows.Forms.PrintDialog
     Friend WithEvents InformationToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents Version161011ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents VersionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ExportierenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ExcelToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ExcelcsvToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

@@ -43,7 +43,7 @@ Partial Class MED_Datalogger
         Me.FenviviaToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.SeriennummerSendenToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.InformationToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.Version161011ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.VersionToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.BackgroundWorker1 = New System.ComponentModel.BackgroundWorker()
         Me.PrintDialog1 = New System.Windows.Forms.PrintDialog()
@@ -280,16 +280,16 @@ Partial Class MED_Datalogger
         '
         'InformationToolStripMenuItem
         '
-        Me.InformationToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.Version161011ToolStripMenuItem})
+        Me.InformationToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.VersionToolStripMenuItem})
         Me.InformationToolStripMenuItem.Name = "InformationToolStripMenuItem"
         Me.InformationToolStripMenuItem.Size = New System.Drawing.Size(82, 20)
         Me.InformationToolStripMenuItem.Text = "Information"
         '
-        'Version161011ToolStripMenuItem
+        'VersionToolStripMenuItem
         '
-        Me.Version161011ToolStripMenuItem.Name = "Version161011ToolStripMenuItem"
-        Me.Version161011ToolStripMenuItem.Size = New System.Drawing.Size(180, 22)
-        Me.Version161011ToolStripMenuItem.Text = "Version 24.0327"
+        Me.VersionToolStripMenuItem.Name = "VersionToolStripMenuItem"
+        Me.VersionToolStripMenuItem.Size = New System.Drawing.Size(180, 22)
+        Me.VersionToolStripMenuItem.Text = "Version 24.0327"
         '
         'Label1
         '

@@ -497,8 +497,8 @@ Partial Public Class MED_Datalogger
                 Dim i0 As Integer = 0
 
                 Dim words As String = reply
-                Dim sperator() As Char = {"/"c, ","c}
-                Dim split() = words.Split(sperator)
+                Dim separators() As Char = {"/"c, ","c}
+                Dim split() = words.Split(separators)
                 Dim word As String
                 For Each word In split
                     fixedText(i0) = word

@@ -24,10 +24,10 @@ Partial Public Class MED_Datalogger
                 i += 1
             Next
 
-            Dim Excelname As String
+            Dim pdfFilename As String
 
             ' For example, tool "T100" and file "log12.csv" give "T100-log12.pdf".
-            Excelname = ComboBox1.Text + "-" + Dateiname(0) + ".pdf"
+            pdfFilename = ComboBox1.Text + "-" + Dateiname(0) + ".pdf"
 
             SpreadsheetInfo.SetLicense("YOUR-GEMBOX-LICENSE-KEY")
 
@@ -61,8 +61,8 @@ Partial Public Class MED_Datalogger
             For Each row As DataGridViewRow In TransparentDataGridView1.Rows
                 dt.Rows.Add()
 
-                Dim google As String = ""
-                Dim google1 As String = ""
+                Dim gpslink As String = ""
+                Dim latitude As String = ""
 
                 For Each cell As DataGridViewCell In row.Cells
                     ' Columns 24 and 25 (Y and Z) hold the two coordinates. The link text is
@@ -73,11 +73,11 @@ Partial Public Class MED_Datalogger
                             ' Every cell value must be non-Nothing, because ToString is called on
                             ' it directly.
                             dt.Rows(dt.Rows.Count - 1).Item(cell.ColumnIndex) = cell.Value.ToString
-                            google1 = cell.Value.ToString
-                            google = "http://www.google.com/maps/?q=" + cell.Value.ToString + ","
+                            latitude = cell.Value.ToString
+                            gpslink = "http://www.google.com/maps/?q=" + cell.Value.ToString + ","
                         Else
                             dt.Rows(dt.Rows.Count - 1).Item(cell.ColumnIndex) = cell.Value.ToString
-                            google += cell.Value.ToString
+                            gpslink += cell.Value.ToString
 
                             ' The sheet row equals dt.Rows.Count because InsertDataTable puts the
                             ' header in row 0 and data row n in sheet row n. The later row
@@ -86,8 +86,8 @@ Partial Public Class MED_Datalogger
 
                             ' The link is skipped when the first coordinate starts with "N".
                             ' Column 24 must be non-empty here, or Chars(0) throws.
-                            If google1.Chars(0) <> "N" Then
-                                MyExcelCell.Hyperlink.Location = google
+                            If latitude.Chars(0) <> "N" Then
+                                MyExcelCell.Hyperlink.Location = gpslink
                                 MyExcelCell.Hyperlink.IsExternal = True
                             End If
 
@@ -95,10 +95,10 @@ Partial Public Class MED_Datalogger
 
                             Dim MyExcelCell1 As ExcelCell = excelWorksheet.Cells(dt.Rows.Count, cell.ColumnIndex)
 
-                            Console.WriteLine(google1)
+                            Console.WriteLine(latitude)
 
-                            If google1.Chars(0) <> "N" Then
-                                MyExcelCell1.Hyperlink.Location = google
+                            If latitude.Chars(0) <> "N" Then
+                                MyExcelCell1.Hyperlink.Location = gpslink
                                 MyExcelCell1.Hyperlink.IsExternal = True
                             End If
 
@@ -126,14 +126,13 @@ Partial Public Class MED_Datalogger
 
             Dim maxcol As Integer = excelWorksheet.CalculateMaxUsedColumns()
             Dim _row, [col] As Integer
-            Dim j8 As Integer = 0
 
             ' Rows alternate between light blue (even) and white (odd), counted from the column
             ' header row.
             For _row = 0 To excelWorksheet.Rows.Count - 1
                 For [col] = 0 To maxcol - 1
 
-                    If j8 Mod 2 = 0 Then
+                    If _row Mod 2 = 0 Then
                         excelWorksheet.Cells(_row, [col]).Style.FillPattern.SetSolid(Color.LightBlue)
                     Else
                         excelWorksheet.Cells(_row, [col]).Style.FillPattern.SetSolid(Color.White)
@@ -143,7 +142,6 @@ Partial Public Class MED_Datalogger
 
                 Next [col]
 
-                j8 += 1
 
             Next _row
 
@@ -248,9 +246,9 @@ Partial Public Class MED_Datalogger
 
             If gefragt = 1 Then
                 ' For example, "D:\Reports" and "T100-log12.pdf" give "D:\Reports\T100-log12.pdf".
-                Dim Path11 As String = path + "\" + Excelname
+                Dim Exportpfad As String = path + "\" + pdfFilename
 
-                excelFile.Save(Path11)
+                excelFile.Save(Exportpfad)
 
                 Select Case My.Settings.Sprache
                     Case 0
@@ -340,8 +338,8 @@ Partial Public Class MED_Datalogger
         Dim DataBinary As BinaryReader
         Dim BinaryLength As Integer
 
-        DataBinary = New BinaryReader(File.OpenRead(folderPath))
-        BinaryLength = New System.IO.FileInfo(folderPath).Length()
+        DataBinary = New BinaryReader(File.OpenRead(firmwarePath))
+        BinaryLength = New System.IO.FileInfo(firmwarePath).Length()
 
         Dim BinaryPos As Integer
 
@@ -434,7 +432,7 @@ Partial Public Class MED_Datalogger
     ''' </summary>
     Private Function UpdatePercent() As Integer
         updateBlocks += 1
-        Return CInt(Math.Min(100, CLng(updateBlocks) * 512 * 100 / New FileInfo(folderPath).Length))
+        Return CInt(Math.Min(100, CLng(updateBlocks) * 512 * 100 / New FileInfo(firmwarePath).Length))
     End Function
 
     Private Sub SetProgressTextGerman()
@@ -480,7 +478,7 @@ Partial Public Class MED_Datalogger
 
             If openFileDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
 
-                folderPath = openFileDialog1.FileName
+                firmwarePath = openFileDialog1.FileName
                 updateBlocks = 0
 
                 BackgroundWorker2.WorkerSupportsCancellation = True

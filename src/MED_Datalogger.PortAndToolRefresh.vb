@@ -2,8 +2,8 @@ Imports System.Data.SQLite
 Partial Public Class MED_Datalogger
     Inherits System.Windows.Forms.Form
 
-    Public Shared Sub changeLabelText(ByVal Label1 As Label, ByVal whateva As String)
-        Label1.Invoke(Sub() Label1.Text = whateva)
+    Public Shared Sub changeLabelText(ByVal Label1 As Label, ByVal labelText As String)
+        Label1.Invoke(Sub() Label1.Text = labelText)
     End Sub
 
 

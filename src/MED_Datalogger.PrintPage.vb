@@ -109,7 +109,7 @@ Partial Public Class MED_Datalogger
 
                 Dim iCount As Integer = 0
                 ' Header and cell text both print in 5-point Arial, independent of the grid font.
-                Dim Mask5 As Font = New Font("Arial", 5)
+                Dim cellFont As Font = New Font("Arial", 5)
 
                 'Zeile überschreitet Seitengrenze?
                 If iTopMargin + iCellHeight >= e.MarginBounds.Height - 30 + e.MarginBounds.Top Then
@@ -285,7 +285,7 @@ Partial Public Class MED_Datalogger
                                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(arrColumnLefts(iCount), iTopMargin, _
                                     arrColumnWidths(iCount), iHeaderHeight))
 
-                                e.Graphics.DrawString(oColumn.HeaderText, Mask5, New SolidBrush(oColumn.HeaderCell.InheritedStyle.ForeColor), _
+                                e.Graphics.DrawString(oColumn.HeaderText, cellFont, New SolidBrush(oColumn.HeaderCell.InheritedStyle.ForeColor), _
                                     New RectangleF(arrColumnLefts(iCount), iTopMargin, _
                                     arrColumnWidths(iCount), iHeaderHeight), strFormat)
                                 iCount += 1
@@ -315,7 +315,7 @@ Partial Public Class MED_Datalogger
                             End If
 
                             'Druckausgabe der Textinformationen
-                            e.Graphics.DrawString(Convert.ToString(oCell.Value), Mask5, _
+                            e.Graphics.DrawString(Convert.ToString(oCell.Value), cellFont, _
                                 New SolidBrush(oCell.InheritedStyle.ForeColor), _
                                 New RectangleF(arrColumnLefts(iCount), iTopMargin, _
                                 arrColumnWidths(iCount), iCellHeight), strFormat)

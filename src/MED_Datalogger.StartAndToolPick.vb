@@ -394,12 +394,12 @@ Partial Public Class MED_Datalogger
             Dim command As New SQLite.SQLiteCommand(sql, m_dbConnection)
             command.Parameters.AddWithValue("@tool", ComboBox1.Text)
             Dim reader As SQLite.SQLiteDataReader = command.ExecuteReader()
-            Dim ri As String = Nothing
+            Dim toolId As String = Nothing
             ' Tool names are not unique in the schema, so when several rows match, the last ID
-            ' read wins. When none match, ri stays Nothing and the queries below bind NULL, which
+            ' read wins. When none match, toolId stays Nothing and the queries below bind NULL, which
             ' matches no row. Both the description and the file list then stay empty.
             While reader.Read
-                ri = reader.Item("ID")
+                toolId = reader.Item("ID")
             End While
             reader.Close()
 
@@ -407,7 +407,7 @@ Partial Public Class MED_Datalogger
             ' filters the logs.
             sql = "SELECT * FROM tools WHERE ID = @id"
             Dim Command1 As New SQLite.SQLiteCommand(sql, m_dbConnection)
-            Command1.Parameters.AddWithValue("@id", ri)
+            Command1.Parameters.AddWithValue("@id", toolId)
             Dim reader1 As SQLite.SQLiteDataReader = Command1.ExecuteReader()
 
             RichTextBox1.Clear()
@@ -427,7 +427,7 @@ Partial Public Class MED_Datalogger
             sql = "SELECT * FROM Logs WHERE TID= @tid"
             Dim Command2 As New SQLite.SQLiteCommand(sql, m_dbConnection)
             ' logs.TID holds a tools.ID, so one tool lists all of its log files here.
-            Command2.Parameters.AddWithValue("@tid", ri)
+            Command2.Parameters.AddWithValue("@tid", toolId)
             Dim reader2 As SQLite.SQLiteDataReader = Command2.ExecuteReader()
             ComboBox2.Items.Clear()
             While reader2.Read

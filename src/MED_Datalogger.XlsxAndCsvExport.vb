@@ -56,7 +56,7 @@ Partial Public Class MED_Datalogger
         printOptions.RightMargin = 0.2
         printOptions.BottomMargin = 0.4
         printOptions.FooterMargin = 0.2
-        printOptions.PaperType = PaperType.PaperA4
+        printOptions.PaperType = PaperType.A4
 
 
         Dim dt As New DataTable
@@ -67,7 +67,7 @@ Partial Public Class MED_Datalogger
         For Each r As DataGridViewRow In TransparentDataGridView1.Rows
             dt.Rows.Add()
             Dim gpslink As String = ""
-            Dim n_e As String = ""
+            Dim latitude As String = ""
             For Each cell As DataGridViewCell In r.Cells
                 ' Columns 24 and 25 hold a position pair; the value of 24 is kept and joined with
                 ' 25 into one map query, so 24 must come before 25 in the cell order.
@@ -75,7 +75,7 @@ Partial Public Class MED_Datalogger
                     If cell.ColumnIndex = 24 Then
                         dt.Rows(dt.Rows.Count - 1).Item(cell.ColumnIndex) = cell.Value.ToString
 
-                        n_e = cell.Value.ToString
+                        latitude = cell.Value.ToString
                         gpslink = "http://www.google.com/maps/?q=" & cell.Value.ToString & ","
                     Else
                         dt.Rows(dt.Rows.Count - 1).Item(cell.ColumnIndex) = cell.Value.ToString
@@ -87,7 +87,7 @@ Partial Public Class MED_Datalogger
                         ' that row.
                         cel = worksheet.Cells(dt.Rows.Count, cell.ColumnIndex - 1)
                         ' No link is set when the value of column 24 starts with "N".
-                        If n_e(0) <> "N" Then
+                        If latitude(0) <> "N" Then
                             cel.Hyperlink.Location = gpslink
                             cel.Hyperlink.IsExternal = True
                         End If
@@ -96,8 +96,8 @@ Partial Public Class MED_Datalogger
                         Dim cel2 As ExcelCell
                         cel2 = worksheet.Cells(dt.Rows.Count, cell.ColumnIndex)
 
-                        Console.WriteLine(n_e)
-                        If n_e(0) <> "N" Then
+                        Console.WriteLine(latitude)
+                        If latitude(0) <> "N" Then
                             cel2.Hyperlink.Location = gpslink
                             cel2.Hyperlink.IsExternal = True
                         End If
@@ -123,13 +123,10 @@ Partial Public Class MED_Datalogger
 
         'Hatch
 
-        Dim row_even As Integer
-        row_even = 0
-        ' row_even always equals row, so even rows, including the header row, are light blue and
-        ' odd rows are white.
+        ' Even rows, including the header row, are light blue and odd rows are white.
         For row As Integer = 0 To worksheet.Rows.Count - 1
             For column As Integer = 0 To AnzSpalten - 1
-                If row_even Mod 2 = 0 Then
+                If row Mod 2 = 0 Then
                     worksheet.Cells(row, column).Style.FillPattern.SetSolid(Color.LightBlue)
                 Else
                     worksheet.Cells(row, column).Style.FillPattern.SetSolid(Color.White)
@@ -137,7 +134,6 @@ Partial Public Class MED_Datalogger
                 worksheet.Cells(row, column).Style.Borders.SetBorders(MultipleBorders.Outside Or MultipleBorders.Inside, SpreadsheetColor.FromName(ColorName.Gray), LineStyle.Thin)
 
             Next
-            row_even = row_even + 1
         Next
         ' Column Sizes
         worksheet.Columns("A").SetWidth(8, LengthUnit.Millimeter)

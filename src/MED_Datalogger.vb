@@ -27,7 +27,7 @@ Partial Public Class MED_Datalogger
     Dim tryNextID As Integer
     Public all As Integer = 0
     Dim openFileDialog1 As New OpenFileDialog
-    Dim folderPath As String
+    Dim firmwarePath As String
     Dim updateBlocks As Integer
 
     Private components As System.ComponentModel.IContainer

@@ -87,7 +87,6 @@ End Class
 
 Public Enum PaperType
     A4 = 9
-    PaperA4 = 9
 End Enum
 
 Public Enum LengthUnit
