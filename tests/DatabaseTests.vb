@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 5, 6, 20, 21, 22 and 23: what the program does with the tools and logs it has stored.
+''' What the program does with the tools and logs it has stored.
 ''' </summary>
 Public Class DatabaseTests
 

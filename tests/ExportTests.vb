@@ -5,8 +5,7 @@ Imports GemBox.Spreadsheet
 Imports UglyToad.PdfPig
 
 ''' <summary>
-''' Jobs 9 to 15 and 25: print, the .csv, .xlsx and .pdf exports and the map link, on logs shown
-''' in the grid.
+''' Print, the .csv, .xlsx and .pdf exports and the map link, on logs shown in the grid.
 ''' </summary>
 Public Class ExportTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 1, 2, 19 and 26: start, port choice, exit and resize.
+''' Start, port choice, exit and resize.
 ''' </summary>
 Public Class StartTests
 

@@ -1,6 +1,6 @@
 ''' <summary>
-''' Jobs 3, 4, 7, 8, 16, 17 and 24: the jobs that talk to the tool, here its stand-in on a
-''' pseudo-terminal.
+''' What talks to the tool, here its stand-in on a pseudo-terminal: download, cancel, closing
+''' files, clock, firmware update and the serial number prefix.
 ''' </summary>
 Public Class ToolTests
 
