@@ -378,7 +378,7 @@ Partial Public Class MED_Datalogger
             Loop
 
             For k As Integer = 0 To receivedCount - 1 Step 1
-                mySerialPort.Write(Convert.ToChar((transferbuffer(k))))
+                mySerialPort.Write(Convert.ToChar(transferbuffer(k)))
             Next
 
             ' Ends each chunk with the port's NewLine before waiting for the acknowledgement.
