@@ -265,6 +265,9 @@ Partial Public Class MED_Datalogger
 
             ' The deleted log can no longer be selected, so the grid and the log list are emptied
             ' before the list is refilled.
+            ' Under Mono an emptied grid that was scrolled right fails to paint; moving to the first
+            ' cell first scrolls it back.
+            If TransparentDataGridView1.Rows.Count > 0 Then TransparentDataGridView1.CurrentCell = TransparentDataGridView1(0, 0)
             TransparentDataGridView1.DataSource = Nothing
             TransparentDataGridView1.Refresh()
 

@@ -33,6 +33,9 @@ Partial Public Class MED_Datalogger
         End Try
     End Sub
     Private Sub RefreshBox(ByVal Name As String)
+        ' Under Mono an emptied grid that was scrolled right fails to paint; moving to the first
+        ' cell first scrolls it back.
+        If TransparentDataGridView1.Rows.Count > 0 Then TransparentDataGridView1.CurrentCell = TransparentDataGridView1(0, 0)
         TransparentDataGridView1.DataSource = Nothing
         TransparentDataGridView1.Refresh()
         ComboBox2.Text = ""

@@ -379,6 +379,9 @@ Partial Public Class MED_Datalogger
         ' data the worker is using.
         If (BackgroundWorker1.IsBusy = False) Then
 
+            ' Under Mono an emptied grid that was scrolled right fails to paint; moving to the first
+            ' cell first scrolls it back.
+            If TransparentDataGridView1.Rows.Count > 0 Then TransparentDataGridView1.CurrentCell = TransparentDataGridView1(0, 0)
             TransparentDataGridView1.DataSource = Nothing
             TransparentDataGridView1.Refresh()
 

@@ -27,6 +27,12 @@ Public Class DatabaseTests
             Assert.Equal({"LOG1.LOG", "LOG2.LOG"}, ui.Form.ComboBox2.Items.Cast(Of String)())
             ui.Pick("B123456")
             Assert.Equal({"LOG1.LOG"}, ui.Form.ComboBox2.Items.Cast(Of String)())
+            ' A grid scrolled to its last column is emptied for the next tool without a crash.
+            ui.Pick("M123456", "LOG1.LOG")
+            Dim grid = ui.Form.TransparentDataGridView1
+            ui.Run(Sub() grid.CurrentCell = grid(grid.Columns.Count - 1, 0))
+            ui.Pick("B123456")
+            Assert.Equal(0, grid.Columns.Count)
         End Using
     End Sub
 
